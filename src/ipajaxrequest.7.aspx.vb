@@ -1,0 +1,255 @@
+Imports System.Web
+Imports System.Web.Services
+Imports System.IO
+Imports System.Web.Script.Services
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports Cylaza.Mediware.CAS.Domain
+
+Partial Class IP_IPAjaxRequest
+    Inherits System.Web.UI.Page
+    Implements System.Web.SessionState.IRequiresSessionState
+#Region "IP PageBa Methods"
+
+
+#Region "IP Petty Cash"
+    Private Sub IP_GetDoctor(ByVal mhcode As String, ByVal searchval As String)
+        Dim objGenFun As New GenFunction
+        Dim objSysSettings As New SettingsBLL()
+        Dim IPAdmissionBLL As New IPAdmissionBLL()
+        Dim id As New DataTable
+        Dim stringval As New StringBuilder()
+        Try
+            id = IPAdmissionBLL.GetMultiDoctor(mhcode, searchval)
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In id.Rows
+                stringval.AppendLine("<li><a href=""javascript:InsertDoctor('" & dr("DOC_NAME") & "','" & dr("DO_CODE") & "');"">" & HighlightMatch(dr("DOC_NAME").ToString(), searchval) & "</a></li>")
+            Next
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("</Ul>")
+            End If
+            Response.Write(stringval.ToString)
+        Catch ex As Exception
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+    Private Sub IP_GetSearchDoctor(ByVal mhcode As String, ByVal searchval As String)
+        Dim objGenFun As New GenFunction
+        Dim objSysSettings As New SettingsBLL()
+        Dim IPAdmissionBLL As New IPAdmissionBLL()
+        Dim id As New DataTable
+        Dim stringval As New StringBuilder()
+        Try
+            id = IPAdmissionBLL.GetMultiDoctor(mhcode, searchval)
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In id.Rows
+                stringval.AppendLine("<li><a href=""javascript:InsertSearchDoctor('" & dr("DOC_NAME") & "','" & dr("DO_CODE") & "');"">" & HighlightMatch(dr("DOC_NAME").ToString(), searchval) & "</a></li>")
+            Next
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("</Ul>")
+            End If
+            Response.Write(stringval.ToString)
+        Catch ex As Exception
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+    Private Sub IP_GetAdmissionType(ByVal searchval As String)
+        Dim objGenFun As New GenFunction
+        Dim objSysSettings As New SettingsBLL()
+        Dim IPAdmissionBLL As New IPAdmissionBLL()
+        Dim id As New DataTable
+        Dim stringval As New StringBuilder()
+        Try
+            id = IPAdmissionBLL.GetAdmissionType()
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In id.Rows
+                stringval.AppendLine("<li><a href=""javascript:InsertAdmissionType('" & dr("ADC_DESCRIPTION") & "','" & dr("AD_CODE") & "');"">" & HighlightMatch(dr("ADC_DESCRIPTION").ToString(), searchval) & "</a></li>")
+            Next
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("</Ul>")
+            End If
+            Response.Write(stringval.ToString)
+        Catch ex As Exception
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
+    Private Sub IP_GetReasonForAdmissionType(ByVal searchval As String)
+        Dim objGenFun As New GenFunction
+        Dim objSysSettings As New SettingsBLL()
+        Dim IPAdmissionBLL As New IPAdmissionBLL()
+        Dim id As New DataTable
+        Dim stringval As New StringBuilder()
+        Try
+            id = IPAdmissionBLL.GetReasonForAdmissionType(searchval)
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In id.Rows
+                stringval.AppendLine("<li><a href=""javascript:InsertReasonForAdmission('" & dr("RSC_DESC") & "','" & dr("RS_CODE") & "','" & dr("RSN_DAYS") & "');"">" & HighlightMatch(dr("RSC_DESC").ToString(), searchval) & "</a></li>")
+            Next
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("</Ul>")
+            End If
+            Response.Write(stringval.ToString)
+        Catch ex As Exception
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+    Private Sub IP_RelationsList(ByVal sWord As String)
+        Dim strgenfun As New GenFunction
+        Dim objSysSettings As New SettingsBLL()
+        Dim dtresult As New DataTable
+        Dim strval As New StringBuilder
+
+        Try
+            dtresult = objSysSettings.GetRelations(sWord, "")
+            If dtresult.Rows.Count > 0 Then
+                strval.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In dtresult.Rows
+                strval.AppendLine("<li><a href=""javascript:InsertSpouceRelation('" & dr("RELATIONCODE") & "','" & dr("RELATIONSHIP") & "');"">" & HighlightMatch(dr("RELATIONSHIP").ToString(), sWord) & "</a></li>")
+            Next
+            If dtresult.Rows.Count > 0 Then
+                strval.AppendLine("</Ul>")
+            End If
+            Response.Write(strval.ToString)
+        Catch ex As Exception
+            strgenfun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
+    Private Sub IP_GetPackage(ByVal sWord As String)
+        Dim strgenfun As New GenFunction
+        Dim objRcmd As New IPAdmissionBLL()
+        Dim dtresult As New DataTable
+        Dim strval As New StringBuilder()
+        Try
+            dtresult = objRcmd.GetDatatableForPackage(sWord, "")
+            If dtresult.Rows.Count > 0 Then
+                strval.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In dtresult.Rows
+                strval.AppendLine("<li><a href=""javascript:InsertPackage('" & dr("PKC_DESC") & "','" & dr("PK_CODE") & "','" & dr("Amount") & "');"">" & HighlightMatch(dr("PKC_DESC").ToString(), sWord) & "</a></li>")
+            Next
+            If dtresult.Rows.Count > 0 Then
+                strval.AppendLine("</Ul>")
+            End If
+            Response.Write(strval.ToString)
+        Catch ex As Exception
+            strgenfun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+
+    End Sub
+    Private Sub SchemeList(ByVal sWord As String)
+        Dim strgenfun As New GenFunction
+        Dim objSysSettings As New IPAdmissionBLL()
+        Dim dtresult As New DataTable
+        Dim strval As New StringBuilder
+
+        Try
+            dtresult = objSysSettings.GetAllScheme(sWord)
+            If dtresult.Rows.Count > 0 Then
+                strval.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In dtresult.Rows
+                strval.AppendLine("<li><a href=""javascript:InsertPtScheme('" & dr("SC_CODE") & "','" & dr("SCC_DESC") & "');"">" & HighlightMatch(dr("SCC_DESC").ToString(), sWord) & "</a></li>")
+            Next
+            If dtresult.Rows.Count > 0 Then
+                strval.AppendLine("</Ul>")
+            End If
+            Response.Write(strval.ToString)
+        Catch ex As Exception
+            strgenfun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+    Private Sub IP_Getid(ByVal searchval As String)
+        Dim objGenFun As New GenFunction
+        Dim objSysSettings As New IPAdmissionBLL()
+        Dim id As New DataTable
+        Dim stringval As New StringBuilder()
+        Try
+            id = objSysSettings.GetID(searchval)
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In id.Rows
+                stringval.AppendLine("<li><a href=""javascript:InsertID('" & dr("ID_CODE") & "','" & dr("IDC_DESC") & "');"">" & HighlightMatch(dr("IDC_DESC").ToString(), searchval) & "</a></li>")
+            Next
+            If id.Rows.Count > 0 Then
+                stringval.AppendLine("</Ul>")
+            End If
+            Response.Write(stringval.ToString)
+        Catch ex As Exception
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+    Private Sub IP_Description(Optional ByVal sWord As String = "")
+        Dim strgenfun As New GenFunction
+        Dim objRcmd As New IPPettyCashBLL()
+        Dim dtresult As New DataTable
+        Dim strval As New StringBuilder()
+        Try
+            dtresult = objRcmd.GeDescriptionList("")
+            If dtresult.Rows.Count > 0 Then
+                strval.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In dtresult.Rows
+                strval.AppendLine("<li><a href=""javascript:InsertDescription('" & dr("PtC_DESCRIPTION") & "','" & dr("PtC_CODE") & "');"">" & HighlightMatch(dr("PtC_DESCRIPTION").ToString(), sWord) & "</a></li>")
+            Next
+            If dtresult.Rows.Count > 0 Then
+                strval.AppendLine("</Ul>")
+            End If
+            Response.Write(strval.ToString)
+        Catch ex As Exception
+            strgenfun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
+#End Region
+    Public Sub getprocategory(ByVal mhcode As String, seachval As String)
+        Dim objbuild As New IPHeadBLL()
+        Dim uhid As String = ""
+        Dim idSeries As New DataTable()
+        Dim sstring As New StringBuilder
+        Try
+            idSeries = objbuild.getprocategory(seachval)
+            If idSeries.Rows.Count > 0 Then
+                sstring.AppendLine("<Ul>")
+            End If
+            For Each dr As DataRow In idSeries.Rows
+                sstring.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:Insertcategory('" & dr("PCC_DESC").ToString.Replace("'", "\'") & "','" & dr("PC_CODE") & "');"">" & HighlightMatch(dr("PCC_DESC").ToString(), seachval) & "</a></li>")
+            Next
+            If idSeries.Rows.Count > 0 Then
+                sstring.AppendLine("</Ul>")
+            End If
+            Response.Write(sstring.ToString)
+        Catch ex As Exception
+            Dim st As New GenFunction
+            st.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
+    Private Shared Function HighlightMatch(ByVal text As String, ByVal searchval As String) As String
+        Dim marked As String = "<span style='color:red'>" & HttpUtility.HtmlEncode(searchval) & "</span>"
+        Dim sb As New StringBuilder()
+        Dim last As Integer = 0
+        For Each m As Match In Regex.Matches(text, Regex.Escape(searchval), RegexOptions.IgnoreCase)
+            sb.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
+            sb.Append(marked)
+            last = m.Index + m.Length
+        Next
+        sb.Append(HttpUtility.HtmlEncode(text.Substring(last)))
+        Return sb.ToString()
+    End Function
+
+
+#End Region
+
+End Class
