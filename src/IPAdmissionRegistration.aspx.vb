@@ -127,15 +127,5 @@ Partial Class IP_IPAjaxRequest
     End Sub
 #End Region
 
-    Private Function HighlightSearchText(ByVal text As String, ByVal searchval As String) As String
-        If String.IsNullOrEmpty(searchval) Then
-            Return HttpUtility.HtmlEncode(text)
-        End If
-        Dim parts() As String = Regex.Split(text, Regex.Escape(searchval), RegexOptions.IgnoreCase)
-        For i As Integer = 0 To parts.Length - 1
-            parts(i) = HttpUtility.HtmlEncode(parts(i))
-        Next
-        Return String.Join("<span style='color:red'>" & HttpUtility.HtmlEncode(searchval) & "</span>", parts)
-    End Function
 
 End Class

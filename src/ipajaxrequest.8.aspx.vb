@@ -276,9 +276,5 @@ Partial Public Class IP_IPAjaxRequest
         Return System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
     End Function
 
-    Private Shared Function HighlightMatch(ByVal text As String, ByVal word As String) As String
-        Dim encodedWord As String = System.Web.HttpUtility.HtmlEncode(word)
-        Return System.Text.RegularExpressions.Regex.Replace(System.Web.HttpUtility.HtmlEncode(text), System.Text.RegularExpressions.Regex.Escape(encodedWord), "<span style='color:red'>" + encodedWord.Replace("$", "$$") + "</span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-    End Function
 
 End Class
