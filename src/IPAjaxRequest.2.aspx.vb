@@ -36,6 +36,7 @@ Partial Class IP_IPAjaxRequest
             Dim statusclass As String = ""
             Dim whereCond As String = ""
 
+            HospitalSettingsDto = SettingsBLL.GetHospitalSettings()
             If RcCatCode.Trim().Length > 0 Then
                 If RcCatCode = "O" Then
                     ' Occupied beds with more than one open allocation (no release date in rmall)
@@ -81,7 +82,6 @@ Partial Class IP_IPAjaxRequest
             Else
                 DtBedStatus = IPDrugBLL.GetBedStatus(NSCode, , "Y")
             End If
-            HospitalSettingsDto = SettingsBLL.GetHospitalSettings()
             ' The list runs to 23:59:59 today (tomorrow minus one second).
             DtIPLIST = IPAdmiss.GetIPList(Date.Today.AddDays(1).AddSeconds(-1), NSCode, "", HospitalSettingsDto.DichargeHours, , "BS")
 

@@ -221,7 +221,7 @@ Partial Public Class IP_IPAjaxRequest
                 For Each dr As DataRow In dtbType.Rows
 
                     If Not (dr("Cr_Name").ToString().Equals("null")) Then
-                        sb.AppendLine("<tr tabindex='" & iRow & "'>" & "<td class='trclassUOM' tabindex='" & iRow & "' id=row_" & iCnt & "><a href='javascript:void(0)'  style='text-decoration: none' onclick=""javascript:InsertCurrency('" & JsArg(dr("Cr_Code")) & "','" & JsArg(dr("Cr_Rate")) & "','" & JsArg(dr("Cr_Name")) & "','" & JsArg(dr("Cr_Notation")) & "');"">" + HighlightMatch(dr("Cr_Name").ToString, Whr) & "</a></td>" & "<td class='trclassUOM' tabindex='" & iRow & "' id=row_" & iCnt & "><spab    onclick=""javascript:InsertCurrency('" & JsArg(dr("Cr_Code")) & "','" & JsArg(dr("Cr_Rate")) & "','" & JsArg(dr("Cr_Name")) & "','" & JsArg(dr("Cr_Notation")) & "');"">" + HighlightMatch(dr("Cr_Rate").ToString, Whr) & "</span></td></tr>")
+                        sb.AppendLine("<tr tabindex='" & iRow & "'>" & "<td class='trclassUOM' tabindex='" & iRow & "' id=row_" & iCnt & "><a href='javascript:void(0)'  style='text-decoration: none' onclick=""javascript:InsertCurrency('" & JsArg(dr("Cr_Code")) & "','" & JsArg(dr("Cr_Rate")) & "','" & JsArg(dr("Cr_Name")) & "','" & JsArg(dr("Cr_Notation")) & "');"">" + HighlightMatch(dr("Cr_Name").ToString, seachval) & "</a></td>" & "<td class='trclassUOM' tabindex='" & iRow & "' id=row_" & iCnt & "><spab    onclick=""javascript:InsertCurrency('" & JsArg(dr("Cr_Code")) & "','" & JsArg(dr("Cr_Rate")) & "','" & JsArg(dr("Cr_Name")) & "','" & JsArg(dr("Cr_Notation")) & "');"">" + HighlightMatch(dr("Cr_Rate").ToString, seachval) & "</span></td></tr>")
                     End If
                 Next
                 sb.AppendLine("</tbody>")
@@ -245,7 +245,7 @@ Partial Public Class IP_IPAjaxRequest
 
         Try
             If Request("CustCode") <> "" Then
-                whrCls = " CUC_NAME like '%" + sWord.ToUpper.Replace("'", "''") + "%' AND CU_CODE='" + Request("CustCode").Trim().Replace("'", "''") + "')"
+                whrCls = " CUC_NAME like '%" + sWord.ToUpper.Replace("'", "''") + "%' AND CU_CODE='" + Request("CustCode").Trim().Replace("'", "''") + "'"
             Else
                 whrCls = " CUC_NAME like '%" + sWord.ToUpper.Replace("'", "''") + "%'"
             End If
