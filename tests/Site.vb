@@ -11,12 +11,16 @@ Imports Xunit
 Public Class Site
     Implements IDisposable
     Public Const Url = "http://127.0.0.1:8080/"
-    Private ReadOnly Started As Process
+    Public Shared ReadOnly Root As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."))
+    Private Started As Process
 
     Public Sub New()
-        If Answers() Then Return
-        Dim root = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."))
-        Started = Process.Start(New ProcessStartInfo("bash", "start.sh") With {.WorkingDirectory = root, .UseShellExecute = False})
+        If Not Answers() Then Start()
+        SiteTest.ResetDatabase()
+    End Sub
+
+    Private Sub Start()
+        Started = Process.Start(New ProcessStartInfo("bash", "start.sh") With {.WorkingDirectory = Root, .UseShellExecute = False})
         Dim deadline = DateTime.Now.AddMinutes(3)
         Do Until Answers()
             If Started.HasExited OrElse DateTime.Now > deadline Then Throw New Exception("start.sh did not bring the site up")
@@ -50,10 +54,13 @@ End Class
 <Collection("site")>
 Public MustInherit Class SiteTest
     Implements IDisposable
+    Private Shared ReadOnly Connection As String = ConfigurationManager.ConnectionStrings("CAS").ConnectionString
     Protected ReadOnly Http As New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri(Site.Url)}
 
-    Protected Sub SignIn(userCode As String)
+    ' Signs in through the stand-in and, given a hospital code, picks that hospital as IP_SetMHCode does.
+    Protected Sub SignIn(userCode As String, Optional hoCode As String = Nothing)
         Http.GetStringAsync("SignIn.axd?UserCode=" & Uri.EscapeDataString(userCode)).Wait()
+        If hoCode IsNot Nothing Then Ask("IP_SetMHCode", "MH_Code", hoCode)
     End Sub
 
     ' Body of IPAjaxRequest.aspx?ReqType=reqType&name1=value1&...
@@ -65,27 +72,36 @@ Public MustInherit Class SiteTest
         Return Http.GetStringAsync(q).Result
     End Function
 
-    ' Runs each statement on ipdb; an array after a statement gives its values as @p0, @p1, ...
-    ' Returns the first value of the last statement.
-    Protected Shared Function Sql(ParamArray statements() As Object) As Object
-        Dim result As Object = Nothing
-        Using c As New MySqlConnection(ConfigurationManager.ConnectionStrings("CAS").ConnectionString)
+    ' Runs the statements on ipdb, in order.
+    Protected Shared Sub Sql(ParamArray statements() As String)
+        Using c As New MySqlConnection(Connection)
             c.Open()
-            For i = 0 To statements.Length - 1
-                If TypeOf statements(i) Is Array Then Continue For
-                Using cmd As New MySqlCommand(CStr(statements(i)), c)
-                    If i + 1 < statements.Length AndAlso TypeOf statements(i + 1) Is Array Then
-                        Dim n = 0
-                        For Each v In CType(statements(i + 1), Array)
-                            cmd.Parameters.AddWithValue("@p" & n, v) : n += 1
-                        Next
-                    End If
-                    result = cmd.ExecuteScalar()
+            For Each statement In statements
+                Using cmd As New MySqlCommand(statement, c)
+                    cmd.ExecuteNonQuery()
                 End Using
             Next
         End Using
-        Return result
-    End Function
+    End Sub
+
+    ' Empties every table, then loads the schema again, which puts back the hospital row.
+    Public Shared Sub ResetDatabase()
+        Dim tables As New List(Of String)
+        Using c As New MySqlConnection(Connection)
+            c.Open()
+            Using r = New MySqlCommand("SHOW TABLES", c).ExecuteReader()
+                While r.Read()
+                    tables.Add("DELETE FROM " & r.GetString(0))
+                End While
+            End Using
+        End Using
+        Sql(tables.ToArray())
+        LoadSchema()
+    End Sub
+
+    Protected Shared Sub LoadSchema()
+        Sql(IO.File.ReadAllText(IO.Path.Combine(Site.Root, "src", "App_Data", "schema.sql")))
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Http.Dispose()
