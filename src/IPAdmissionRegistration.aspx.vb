@@ -33,7 +33,8 @@ Partial Class IP_IPAjaxRequest
                 sb.AppendLine("</thead>")
                 sb.AppendLine("<tbody>")
                 For Each row As DataRow In dtroomtype.Rows
-                    sb.AppendLine("<tr class='bedrow' style='cursor:pointer;  background-color:#e1e1e1; border-bottom:1px solid #e1e1e1' tabindex='1' onclick=""javascript:InsertRoomType('" + row("Rt_Code").ToString().Replace("'", "\'") + "','" & row("Rtc_Desc") & "','" & row("Rtc_Alias") & "');""><td class='trclassUOM' tabindex='1' id=row_" & cp & " >" & HighlightSearchText(row("Rtc_Desc").ToString(), searchval) & "</td><td style='text-decoration: none;' class='trclassUOM' tabindex='2' id=row_" & cp & "><span>" & HighlightSearchText(row("Rtc_Alias").ToString(), searchval) & "</span></td></tr>")
+                    sb.AppendLine("<tr class='bedrow' style='cursor:pointer;  background-color:#e1e1e1; border-bottom:1px solid #e1e1e1' tabindex='1' onclick=""javascript:InsertRoomType('" + JsArg(row("Rt_Code")) + "','" & JsArg(row("Rtc_Desc")) & "','" & JsArg(row("Rtc_Alias")) & "');""><td class='trclassUOM' tabindex='1' id=row_" & cp & " >" & HighlightSearchText(row("Rtc_Desc").ToString(), searchval) & "</td><td style='text-decoration: none;' class='trclassUOM' tabindex='2' id=row_" & cp & "><span>" & HighlightSearchText(row("Rtc_Alias").ToString(), searchval) & "</span></td></tr>")
+                    cp = cp + 1
 
                 Next
             End If
@@ -74,11 +75,11 @@ Partial Class IP_IPAjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each row As DataRow In dtroomtype.Rows
-                If IsNothing(Mode) Then
-                    sb.AppendLine("<li><a href='javascript:InsertRoomType('" & row("RTC_ALIAS") & "','" & row("RT_CODE") & "');' onclick=""javascript:InsertRoomType('" & row("RTC_ALIAS") & "','" & row("RT_CODE") & "');"">" & HighlightSearchText(row("RTC_DESC").ToString(), searchval) & "<span style='color:rgb(7, 107, 173);margin-left: 7px;font-weight: bold;'>(" & HighlightSearchText(row("RTC_ALIAS").ToString(), searchval) & ")</span></a></li>")
+                If Trim(Mode) = "" Then
+                    sb.AppendLine("<li><a href='javascript:InsertRoomType('" & JsArg(row("RTC_ALIAS")) & "','" & JsArg(row("RT_CODE")) & "');' onclick=""javascript:InsertRoomType('" & JsArg(row("RTC_ALIAS")) & "','" & JsArg(row("RT_CODE")) & "');"">" & HighlightSearchText(row("RTC_DESC").ToString(), searchval) & "<span style='color:rgb(7, 107, 173);margin-left: 7px;font-weight: bold;'>(" & HighlightSearchText(row("RTC_ALIAS").ToString(), searchval) & ")</span></a></li>")
 
                 ElseIf Mode.Trim = "ByStandRoomType" Then
-                    sb.AppendLine("<li><a href='javascript:InsertByStandRoomType('" & row("RTC_ALIAS") & "','" & row("RT_CODE") & "');' onclick=""javascript:InsertByStandRoomType('" & row("RTC_ALIAS") & "','" & row("RT_CODE") & "');"">" & HighlightSearchText(row("RTC_DESC").ToString(), searchval) & "<span style='color:rgb(7, 107, 173);margin-left: 7px;font-weight: bold;'>(" & HighlightSearchText(row("RTC_ALIAS").ToString(), searchval) & ")</span></a></li>")
+                    sb.AppendLine("<li><a href='javascript:InsertByStandRoomType('" & JsArg(row("RTC_ALIAS")) & "','" & JsArg(row("RT_CODE")) & "');' onclick=""javascript:InsertByStandRoomType('" & JsArg(row("RTC_ALIAS")) & "','" & JsArg(row("RT_CODE")) & "');"">" & HighlightSearchText(row("RTC_DESC").ToString(), searchval) & "<span style='color:rgb(7, 107, 173);margin-left: 7px;font-weight: bold;'>(" & HighlightSearchText(row("RTC_ALIAS").ToString(), searchval) & ")</span></a></li>")
                 End If
             Next
             If dtroomtype.Rows.Count > 0 Then
@@ -113,7 +114,7 @@ Partial Class IP_IPAjaxRequest
             End If
             For Each row As DataRow In dtEncType.Rows
 
-                sb.AppendLine("<li><a href=""javascript:InsertEncounterType('" & row("ECC_DESC") & "','" & row("EC_CODE") & "','" & Type & "');"">" & HighlightSearchText(row("ECC_DESC").ToString(), searchval) & "</a></li>")
+                sb.AppendLine("<li><a href=""javascript:InsertEncounterType('" & JsArg(row("ECC_DESC")) & "','" & JsArg(row("EC_CODE")) & "','" & JsArg(Type) & "');"">" & HighlightSearchText(row("ECC_DESC").ToString(), searchval) & "</a></li>")
             Next
             If dtEncType.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")

@@ -98,6 +98,7 @@ Partial Class IP_IPAjaxRequest
                 ' Counts every returned row, including rows the "S" filter skips later. It also
                 ' gives each group div a unique id suffix.
                 BedCount = BedCount + 1
+                statusclass = ""
                 ' A hold request overrides the stored occupancy state.
                 If DR("REQ_STATUS").ToString = "H" Then
                     statusclass = "Hold"
@@ -156,7 +157,7 @@ Partial Class IP_IPAjaxRequest
                     If Group <> "" Then
                         DoWork.AppendLine("</div>")
                     End If
-                    DoWork.AppendLine("<div class='divRoomStatusHeader' title='divTableStatus" & BedCount & "'>" & DR("RTC_DESC") & "</div><div class='divRoomStatusGroup' style='display:block' id='divTableStatus" & BedCount & "'>")
+                    DoWork.AppendLine("<div class='divRoomStatusHeader' title='divTableStatus" & BedCount & "'>" & HttpUtility.HtmlEncode(DR("RTC_DESC").ToString()) & "</div><div class='divRoomStatusGroup' style='display:block' id='divTableStatus" & BedCount & "'>")
                 End If
                 Group = DR("RTC_DESC")
                 Dim Gender As String = ""
@@ -176,7 +177,7 @@ Partial Class IP_IPAjaxRequest
                         Gender = DR_Patient(0)("PTC_SEX") : ptno = DR_Patient(0)("PT_NO") : PTNAME = DR_Patient(0)("PTNAME") : ipno = DR_Patient(0)("IP_NO") : docode = DR_Patient(0)("DOCODE")
                         history = GF.GetDateString(DR_Patient(0)("IPD_DATE"), "dd/MM/yyyy")
                         ' The tooltip uses &#13 to split the ID and the name onto two lines.
-                        splclick = "data-ptno='" & ptno & "' data-ptname='" & PTNAME & "' " & " data-ipno='" & ipno & "' data-docode='" & docode & "' data-admitdate='" & history & "' " & " title='Patient ID: " & ptno & "&#13Patient Name: " & PTNAME & "' "
+                        splclick = "data-ptno='" & HttpUtility.HtmlEncode(ptno) & "' data-ptname='" & HttpUtility.HtmlEncode(PTNAME) & "' " & " data-ipno='" & HttpUtility.HtmlEncode(ipno) & "' data-docode='" & HttpUtility.HtmlEncode(docode) & "' data-admitdate='" & history & "' " & " title='Patient ID: " & HttpUtility.HtmlEncode(ptno) & "&#13Patient Name: " & HttpUtility.HtmlEncode(PTNAME) & "' "
                     End If
                 Else
                     If DR("BDN_OCCNO") = "0" Then
@@ -199,11 +200,11 @@ Partial Class IP_IPAjaxRequest
                 If DR("BDC_VIPBED") = "Y" Then
                     ' The patient attributes are added only for single occupancy. roomclick
                     ' receives the bed code and the bed number.
-                    DoWork.AppendLine("<div data-statusclass='" & statusclass & "' data-bedcode='" & BdCode & "' data-bedname='" & DR("BDC_NO") & "'    id='" & DR("BDC_NO") & "_" & DR("BDN_OCCNO") & "' " & IIf(DR("BDN_OCCNO") = "1", splclick, "") & "  class='bedno_clm " & statusclass & "'  onclick='roomclick(""" & BdCode & """,""" & DR("BDC_NO") & """);'>")
-                    DoWork.AppendLine("<div  class='VIP' style='display:inline-block; color: black; margin-left:-20px; border:1px solid white; margin-right:5px'>VIP</div>" & DR("BDC_NO") & " <b style='float:right; color:black'>" & Gender & "</b>")
+                    DoWork.AppendLine("<div data-statusclass='" & statusclass & "' data-bedcode='" & HttpUtility.HtmlEncode(BdCode) & "' data-bedname='" & HttpUtility.HtmlEncode(DR("BDC_NO").ToString()) & "'    id='" & HttpUtility.HtmlEncode(DR("BDC_NO").ToString()) & "_" & DR("BDN_OCCNO") & "' " & IIf(DR("BDN_OCCNO") = "1", splclick, "") & "  class='bedno_clm " & statusclass & "'  onclick='roomclick(""" & JsArg(BdCode) & """,""" & JsArg(DR("BDC_NO")) & """);'>")
+                    DoWork.AppendLine("<div  class='VIP' style='display:inline-block; color: black; margin-left:-20px; border:1px solid white; margin-right:5px'>VIP</div>" & HttpUtility.HtmlEncode(DR("BDC_NO").ToString()) & " <b style='float:right; color:black'>" & Gender & "</b>")
 
                 Else
-                    DoWork.AppendLine("<div data-statusclass='" & statusclass & "' data-bedcode='" & BdCode & "' data-bedname='" & DR("BDC_NO") & "'    id='" & RoomNumber & "' " & IIf(DR("BDN_OCCNO") = "1", splclick, "") & "  class='bedno_clm " & statusclass & "'  onclick='roomclick(""" & BdCode & """,""" & DR("BDC_NO") & """);' >" & DR("BDC_NO") & " <b style='float:right; color:black'>" & Gender & "</b>")
+                    DoWork.AppendLine("<div data-statusclass='" & statusclass & "' data-bedcode='" & HttpUtility.HtmlEncode(BdCode) & "' data-bedname='" & HttpUtility.HtmlEncode(DR("BDC_NO").ToString()) & "'    id='" & HttpUtility.HtmlEncode(RoomNumber) & "' " & IIf(DR("BDN_OCCNO") = "1", splclick, "") & "  class='bedno_clm " & statusclass & "'  onclick='roomclick(""" & JsArg(BdCode) & """,""" & JsArg(DR("BDC_NO")) & """);' >" & HttpUtility.HtmlEncode(DR("BDC_NO").ToString()) & " <b style='float:right; color:black'>" & Gender & "</b>")
 
                 End If
 
@@ -215,7 +216,7 @@ Partial Class IP_IPAjaxRequest
                     dtPT = DtIPLIST.Select("BD_CODE='" & DR("BD_CODE") & "'").CopyToDataTable
 
                     For Each drpt As DataRow In dtPT.Rows
-                        DoWork.AppendLine("<div class='PatDetails' style='display:none' >" & drpt("PT_NO") & "   " & drpt("PTNAME") & "</div>")
+                        DoWork.AppendLine("<div class='PatDetails' style='display:none' >" & HttpUtility.HtmlEncode(drpt("PT_NO").ToString()) & "   " & HttpUtility.HtmlEncode(drpt("PTNAME").ToString()) & "</div>")
 
                     Next
                     DoWork.AppendLine("</div>")

@@ -40,24 +40,24 @@ Partial Public Class IP_IPAjaxRequest
                         os = os & "<td>&nbsp;</td>"
                     End If
                     If Not IsDBNull(dr("FullMedicineName")) Then
-                        os = os & "<td>" & ((dr("FullMedicineName")).ToString()) & "</td>"
+                        os = os & "<td>" & HttpUtility.HtmlEncode((dr("FullMedicineName")).ToString()) & "</td>"
                     Else
                         os = os & "<td>&nbsp;</td>"
                     End If
 
                     If Not IsDBNull(dr("Dosage")) Then
-                        os = os & "<td align='center'>" & (dr("Dosage").ToString() & "") & "</td>"
+                        os = os & "<td align='center'>" & HttpUtility.HtmlEncode(dr("Dosage").ToString() & "") & "</td>"
                     Else
                         os = os & "<td>&nbsp;</td>"
                     End If
                     If Not IsDBNull(dr("Route")) Then
-                        os = os & "<td>" & ((dr("Route")).ToString()) & "</td>"
+                        os = os & "<td>" & HttpUtility.HtmlEncode((dr("Route")).ToString()) & "</td>"
                     Else
                         os = os & "<td>&nbsp;</td>"
                     End If
 
                     If Not IsDBNull(dr("OrderedDoc")) Then
-                        os = os & "<td>" & (dr("OrderedDoc").ToString() & "") & "</td>"
+                        os = os & "<td>" & HttpUtility.HtmlEncode(dr("OrderedDoc").ToString() & "") & "</td>"
                     Else
                         os = os & "<td>&nbsp;</td>"
                     End If
@@ -68,7 +68,7 @@ Partial Public Class IP_IPAjaxRequest
 
                         dtUser = objUserProfileBLL.GetDatatable("A.US_CODE = '" & dr("CheckedBy").Trim().Replace("'", "''") & "'")
                         If dtUser.Rows.Count > 0 Then
-                            os = os & "<td>" & (dtUser.Rows(0)("UserShortName").ToString() & "") & "</td>"
+                            os = os & "<td>" & HttpUtility.HtmlEncode(dtUser.Rows(0)("UserShortName").ToString() & "") & "</td>"
                         Else
                             os = os & "<td>&nbsp;</td>"
                         End If
@@ -79,7 +79,7 @@ Partial Public Class IP_IPAjaxRequest
 
                         dtUser = objUserProfileBLL.GetDatatable("A.US_CODE = '" & dr("GivenBy").Trim().Replace("'", "''") & "'")
                         If dtUser.Rows.Count > 0 Then
-                            os = os & "<td>" & (dtUser.Rows(0)("UserShortName").ToString() & "") & "</td>"
+                            os = os & "<td>" & HttpUtility.HtmlEncode(dtUser.Rows(0)("UserShortName").ToString() & "") & "</td>"
                         Else
                             os = os & "<td>&nbsp;</td>"
                         End If
@@ -109,7 +109,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbHtml.AppendLine("<Ul>")
             End If
             For Each Ds As DataRow In dtNS.Rows
-                sbHtml.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SetNSValues('" + Ds("NSC_DESC").ToString().Replace("'", "\'") + "','" & Ds("NS_CODE") & "');"">" + System.Text.RegularExpressions.Regex.Replace(Ds("NSC_DESC").ToString(), sWord.Replace(".", "\."), "<span style='color:red'>" & sWord & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                sbHtml.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SetNSValues('" + JsArg(Ds("NSC_DESC")) + "','" & JsArg(Ds("NS_CODE")) & "');"">" + HighlightSearchText(Ds("NSC_DESC").ToString(), sWord) & "</a></li>")
             Next
 
             If dtNS.Rows.Count > 0 Then
@@ -134,17 +134,17 @@ Partial Public Class IP_IPAjaxRequest
 
 
         If Id = "rptChildDetails_txtGender" Then
-            strGen.AppendLine("<Ul><li><a href='javascript:void(0)' onclick=""javascript:InsertGender('" + Gender1.ToString().Replace("'", "\'") + "','" & GenderValue1 & "');"">" + System.Text.RegularExpressions.Regex.Replace(Gender1.ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li>")
-            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender('" + Gender2.ToString().Replace("'", "\'") + "','" & GenderValue2 & "');"">" + System.Text.RegularExpressions.Regex.Replace(Gender2.ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li>")
-            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender('" + Gender3.ToString().Replace("'", "\'") + "','" & GenderValue3 & "');"">" + System.Text.RegularExpressions.Regex.Replace(Gender3.ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li>")
-            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender('" + Gender4.ToString().Replace("'", "\'") + "','" & GenderValue4 & "');"">" + System.Text.RegularExpressions.Regex.Replace(Gender4.ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li></Ul>")
+            strGen.AppendLine("<Ul><li><a href='javascript:void(0)' onclick=""javascript:InsertGender('" + Gender1.ToString().Replace("'", "\'") + "','" & GenderValue1 & "');"">" + HighlightSearchText(Gender1.ToString(), seachval) + "</a></li>")
+            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender('" + Gender2.ToString().Replace("'", "\'") + "','" & GenderValue2 & "');"">" + HighlightSearchText(Gender2.ToString(), seachval) + "</a></li>")
+            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender('" + Gender3.ToString().Replace("'", "\'") + "','" & GenderValue3 & "');"">" + HighlightSearchText(Gender3.ToString(), seachval) + "</a></li>")
+            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender('" + Gender4.ToString().Replace("'", "\'") + "','" & GenderValue4 & "');"">" + HighlightSearchText(Gender4.ToString(), seachval) + "</a></li></Ul>")
 
         ElseIf Id = "rptStillBirth_txtSBGender" Then
 
-            strGen.AppendLine("<Ul><li><a href='javascript:void(0)' onclick=""javascript:InsertGender2('" + Gender1.ToString().Replace("'", "\'") + "','" & GenderValue1 & "');"">" + System.Text.RegularExpressions.Regex.Replace(Gender1.ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li>")
-            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender2('" + Gender2.ToString().Replace("'", "\'") + "','" & GenderValue2 & "');"">" + System.Text.RegularExpressions.Regex.Replace(Gender2.ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li>")
-            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender2('" + Gender3.ToString().Replace("'", "\'") + "','" & GenderValue3 & "');"">" + System.Text.RegularExpressions.Regex.Replace(Gender3.ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li>")
-            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender2('" + Gender4.ToString().Replace("'", "\'") + "','" & GenderValue4 & "');"">" + System.Text.RegularExpressions.Regex.Replace(Gender4.ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li></Ul>")
+            strGen.AppendLine("<Ul><li><a href='javascript:void(0)' onclick=""javascript:InsertGender2('" + Gender1.ToString().Replace("'", "\'") + "','" & GenderValue1 & "');"">" + HighlightSearchText(Gender1.ToString(), seachval) + "</a></li>")
+            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender2('" + Gender2.ToString().Replace("'", "\'") + "','" & GenderValue2 & "');"">" + HighlightSearchText(Gender2.ToString(), seachval) + "</a></li>")
+            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender2('" + Gender3.ToString().Replace("'", "\'") + "','" & GenderValue3 & "');"">" + HighlightSearchText(Gender3.ToString(), seachval) + "</a></li>")
+            strGen.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertGender2('" + Gender4.ToString().Replace("'", "\'") + "','" & GenderValue4 & "');"">" + HighlightSearchText(Gender4.ToString(), seachval) + "</a></li></Ul>")
         End If
 
         Response.Write(strGen.ToString)
@@ -160,7 +160,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbtable.AppendLine("<Ul>")
             End If
             For Each drpro As DataRow In dtDoclist.Rows
-                sbtable.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" + drpro("DOC_NAME").ToString().Replace("'", "\'") + "','" & drpro("DO_CODE") & "');"">" + System.Text.RegularExpressions.Regex.Replace(drpro("DOC_NAME").ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" & seachval & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                sbtable.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" + JsArg(drpro("DOC_NAME")) + "','" & JsArg(drpro("DO_CODE")) & "');"">" + HighlightSearchText(drpro("DOC_NAME").ToString(), seachval) & "</a></li>")
             Next
 
             If dtDoclist.Rows.Count > 0 Then
@@ -187,7 +187,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbtable.AppendLine("<Ul>")
             End If
             For Each drpro As DataRow In dtDoclist.Rows
-                sbtable.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor2('" + drpro("DOC_NAME").ToString().Replace("'", "\'") + "','" & drpro("DO_CODE") & "');"">" + System.Text.RegularExpressions.Regex.Replace(drpro("DOC_NAME").ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li>")
+                sbtable.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor2('" + JsArg(drpro("DOC_NAME")) + "','" & JsArg(drpro("DO_CODE")) & "');"">" + HighlightSearchText(drpro("DOC_NAME").ToString(), seachval) + "</a></li>")
             Next
 
             If dtDoclist.Rows.Count > 0 Then
@@ -214,7 +214,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbtable.AppendLine("<Ul>")
             End If
             For Each drpro As DataRow In dtDoclist.Rows
-                sbtable.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SBInsertDoctor('" + drpro("DOC_NAME").ToString().Replace("'", "\'") + "','" & drpro("DO_CODE") & "');"">" + System.Text.RegularExpressions.Regex.Replace(drpro("DOC_NAME").ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" + seachval + "</span>", RegexOptions.IgnoreCase) + "</a></li>")
+                sbtable.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SBInsertDoctor('" + JsArg(drpro("DOC_NAME")) + "','" & JsArg(drpro("DO_CODE")) & "');"">" + HighlightSearchText(drpro("DOC_NAME").ToString(), seachval) + "</a></li>")
             Next
 
             If dtDoclist.Rows.Count > 0 Then
@@ -241,7 +241,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbHtml.AppendLine("<Ul>")
             End If
             For Each Ds As DataRow In dtNS.Rows
-                sbHtml.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:IcdsCategory('" & Ds("ITC_DESC").ToString().Replace("'", "\'") & "','" & Ds("IT_CODE") & "');"">" & System.Text.RegularExpressions.Regex.Replace(Ds("ITC_DESC").ToString(), seachval.Replace(".", "\."), "<span style='color:red'>" & seachval & "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                sbHtml.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:IcdsCategory('" & JsArg(Ds("ITC_DESC")) & "','" & JsArg(Ds("IT_CODE")) & "');"">" & HighlightSearchText(Ds("ITC_DESC").ToString(), seachval) & "</a></li>")
             Next
 
             If dtNS.Rows.Count > 0 Then
@@ -277,16 +277,16 @@ Partial Public Class IP_IPAjaxRequest
             For Each Ds As DataRow In dtNS.Rows
 
                 strWord = searchval.Split(" ")
-                SearchValueDescription = Ds("Code").ToString().PadRight(12, " ") & " " & Ds("ICDSDescription").ToString()
+                SearchValueDescription = HttpUtility.HtmlEncode(Ds("Code").ToString().PadRight(12, " ") & " " & Ds("ICDSDescription").ToString())
 
                 For sIndex = 0 To strWord.Count - 1
                     If (strWord(sIndex).Length > 0) Then
-                        SearchValueDescription = Text.RegularExpressions.Regex.Replace(SearchValueDescription, strWord(sIndex).Replace(".", "\."), "<<" & strWord(sIndex) & ">>", Text.RegularExpressions.RegexOptions.IgnoreCase)
+                        SearchValueDescription = Text.RegularExpressions.Regex.Replace(SearchValueDescription, Regex.Escape(HttpUtility.HtmlEncode(strWord(sIndex))), "<<$0>>", Text.RegularExpressions.RegexOptions.IgnoreCase)
                     End If
                 Next
                 SearchValueDescription = SearchValueDescription.Replace("<<", "<span style='color:red'>")
                 SearchValueDescription = SearchValueDescription.Replace(">>", "</span>")
-                sbHtml.AppendLine("<li><a href=""javascript:IcdsDesc('" & Ds("ICDSDescription").ToString().Replace("'", "\'") & "','" & Ds("ITC_DESC").ToString().Replace("'", "\'") & "','" & Ds("IT_CODE").ToString() & "','" & Ds("Code").ToString() & "');"">" & SearchValueDescription & "</a></li>")
+                sbHtml.AppendLine("<li><a href=""javascript:IcdsDesc('" & JsArg(Ds("ICDSDescription")) & "','" & JsArg(Ds("ITC_DESC")) & "','" & JsArg(Ds("IT_CODE")) & "','" & JsArg(Ds("Code")) & "');"">" & SearchValueDescription & "</a></li>")
             Next
 
             If dtNS.Rows.Count > 0 Then
@@ -315,7 +315,7 @@ Partial Public Class IP_IPAjaxRequest
             For Each drpro As DataRow In dt.Rows
                 sbtable.AppendLine("<Option value=" _
                                & drpro("CN_CODE").ToString() _
-                               & ">" & drpro("CNC_DESC").ToString() _
+                               & ">" & HttpUtility.HtmlEncode(drpro("CNC_DESC").ToString()) _
                                & "</Option>")
             Next
         End If

@@ -93,10 +93,9 @@ Partial Class IP_IPAjaxRequest
 
                 sbScript.AppendLine("<input type='hidden' id='hidIpNo' runat='server' value='" & HttpUtility.HtmlEncode(row("IP_NO").ToString()) & "' />" &
                                      "<input type='hidden' value='" & HttpUtility.HtmlEncode(row("sac_alias").ToString().Replace(".", "") & ". " & row("PTNAME").ToString()) & "' runat='server' id='hdptname' />")
-                ' Doc_Name goes through StrConv here without the DBNull check used for the Doctor
-                ' cell. A null value fails the conversion and aborts the fragment.
+                ' A null Doc_Name gives "Dr. " here, where the Doctor cell stays empty.
                 sbScript.AppendLine("<input type='hidden' id='hidPtNo' runat='server' value='" & HttpUtility.HtmlEncode(row("PT_NO").ToString()) & "' />" &
-                                     "<input type='hidden' value='Dr. " & HttpUtility.HtmlEncode(StrConv(row("Doc_Name"), VbStrConv.ProperCase)) & "' runat='server' id='hddcname' /></td>")
+                                     "<input type='hidden' value='Dr. " & HttpUtility.HtmlEncode(StrConv(row("Doc_Name").ToString(), VbStrConv.ProperCase)) & "' runat='server' id='hddcname' /></td>")
 
 
                 sbScript.AppendLine("<td  style='width:10%'>" & Convert.ToDateTime(row("IPD_DATE")).Date.ToString("dd/MM/yyyy") & "</td>")
@@ -182,7 +181,7 @@ Partial Class IP_IPAjaxRequest
                     End If
                 End If
                 If Not IsDBNull(row("Cu_code")) Then
-                    StrPtNo = StrPtNo & "<img src='../Img/user3.png' title='Customer: " & HttpUtility.HtmlEncode(row("CuC_name").ToString()) & "' alt='alert img' style='width:'16px'/>"
+                    StrPtNo = StrPtNo & "<img src='../Img/user3.png' title='Customer: " & HttpUtility.HtmlEncode(row("CuC_name").ToString()) & "' alt='alert img' style='width:16px'/>"
                 End If
                 '----MLC
                 If Not IsDBNull(row("SurgeryReqcount")) Then

@@ -25,7 +25,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbuf.AppendLine("<li style=""background-color: #407EEF;color: white;""><span style=""width:60%; float:left"">Room Type</span><span>Alias</span></li>")
             End If
             For Each dr As DataRow In ds.Rows
-                sbuf.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectRoomType('" & dr("RTC_DESC").ToString.Replace("'", "\'") & "','" & dr("RT_CODE") & "','" & dr("RC_CODE") & "');"">" & HighlightSearch(dr("RTC_DESC").ToString, searchval) & "</a><i>" & dr("RTC_ALIAS").ToString & "</i><div class=""Clear""></div> </li>")
+                sbuf.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectRoomType('" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RC_CODE")) & "');"">" & HighlightSearch(dr("RTC_DESC").ToString, searchval) & "</a><i>" & HttpUtility.HtmlEncode(dr("RTC_ALIAS").ToString) & "</i><div class=""Clear""></div> </li>")
             Next
             If ds.Rows.Count > 0 Then
                 sbuf.AppendLine("</Ul>")
@@ -48,7 +48,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbuf.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In ds.Rows
-                sbuf.AppendLine("<li><a style=""width:50px; float:left"" href='javascript:void(0)' onclick=""javascript:SelectBedType('" & dr("BDC_NO").ToString.Replace("'", "\'") & "','" & dr("BD_CODE") & "');"">" & HighlightSearch(dr("BDC_NO").ToString, searchval) & "</a><i style=""width:50px; float:left"">" & dr("NSC_ALIAS").ToString & "</i><i style=""width:40px; float:left"">" & dr("RTC_ALIAS").ToString & "</i><div class=""Clear""></div> </li>")
+                sbuf.AppendLine("<li><a style=""width:50px; float:left"" href='javascript:void(0)' onclick=""javascript:SelectBedType('" & JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) & "');"">" & HighlightSearch(dr("BDC_NO").ToString, searchval) & "</a><i style=""width:50px; float:left"">" & HttpUtility.HtmlEncode(dr("NSC_ALIAS").ToString) & "</i><i style=""width:40px; float:left"">" & HttpUtility.HtmlEncode(dr("RTC_ALIAS").ToString) & "</i><div class=""Clear""></div> </li>")
             Next
 
             If ds.Rows.Count > 0 Then
@@ -72,7 +72,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbuf.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sbuf.AppendLine("<li><a href=""javascript:InsertSalutation('" & dr("SAC_ALIAS") & "','" & dr("SA_CODE") & "');"">" & HighlightSearch(dr("SAC_ALIAS").ToString, searchval) & "</a></li>")
+                sbuf.AppendLine("<li><a href=""javascript:InsertSalutation('" & JsArg(dr("SAC_ALIAS")) & "','" & JsArg(dr("SA_CODE")) & "');"">" & HighlightSearch(dr("SAC_ALIAS").ToString, searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sbuf.AppendLine("</Ul>")
@@ -94,7 +94,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbuf.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sbuf.AppendLine("<li><a href=""javascript:InsertDelivery('" & dr("DLC_DESC") & "','" & dr("DL_CODE") & "');"">" & HighlightSearch(dr("DLC_DESC").ToString, searchval) & "</a></li>")
+                sbuf.AppendLine("<li><a href=""javascript:InsertDelivery('" & JsArg(dr("DLC_DESC")) & "','" & JsArg(dr("DL_CODE")) & "');"">" & HighlightSearch(dr("DLC_DESC").ToString, searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sbuf.AppendLine("</Ul>")
@@ -116,7 +116,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbuf.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sbuf.AppendLine("<li><a href=""javascript:InsertDeliveryType('" & dr("DTC_DESC") & "','" & dr("DT_CODE") & "');"">" & HighlightSearch(dr("DTC_DESC").ToString, searchval) & "</a></li>")
+                sbuf.AppendLine("<li><a href=""javascript:InsertDeliveryType('" & JsArg(dr("DTC_DESC")) & "','" & JsArg(dr("DT_CODE")) & "');"">" & HighlightSearch(dr("DTC_DESC").ToString, searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sbuf.AppendLine("</Ul>")
@@ -138,7 +138,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbuf.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sbuf.AppendLine("<li><a href=""javascript:InsertGravida('" & dr("GVC_DESC") & "','" & dr("GV_CODE") & "');"">" & HighlightSearch(dr("GVC_DESC").ToString, searchval) & "</a></li>")
+                sbuf.AppendLine("<li><a href=""javascript:InsertGravida('" & JsArg(dr("GVC_DESC")) & "','" & JsArg(dr("GV_CODE")) & "');"">" & HighlightSearch(dr("GVC_DESC").ToString, searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sbuf.AppendLine("</Ul>")
@@ -160,7 +160,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbuf.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sbuf.AppendLine("<li><a href=""javascript:InsertPara('" & dr("PRC_DESC") & "','" & dr("PR_CODE") & "');"">" & HighlightSearch(dr("PRC_DESC").ToString, searchval) & "</a></li>")
+                sbuf.AppendLine("<li><a href=""javascript:InsertPara('" & JsArg(dr("PRC_DESC")) & "','" & JsArg(dr("PR_CODE")) & "');"">" & HighlightSearch(dr("PRC_DESC").ToString, searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sbuf.AppendLine("</Ul>")
@@ -183,7 +183,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbuf.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sbuf.AppendLine("<li><a href=""javascript:InsertReasonForAdmission2('" & dr("RSC_DESC") & "','" & dr("RS_CODE") & "','" & dr("RSN_DAYS") & "');"">" & HighlightSearch(dr("RSC_DESC").ToString, searchval) & "</a></li>")
+                sbuf.AppendLine("<li><a href=""javascript:InsertReasonForAdmission2('" & JsArg(dr("RSC_DESC")) & "','" & JsArg(dr("RS_CODE")) & "','" & JsArg(dr("RSN_DAYS")) & "');"">" & HighlightSearch(dr("RSC_DESC").ToString, searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sbuf.AppendLine("</Ul>")
@@ -205,7 +205,7 @@ Partial Public Class IP_IPAjaxRequest
                 sbuf.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                sbuf.AppendLine("<li><a href=""javascript:InsertRoomType('" & dr("RTC_ALIAS") & "','" & dr("RT_CODE") & "');"">" & HighlightSearch(dr("RTC_ALIAS").ToString, searchval) & "</a></li>")
+                sbuf.AppendLine("<li><a href=""javascript:InsertRoomType('" & JsArg(dr("RTC_ALIAS")) & "','" & JsArg(dr("RT_CODE")) & "');"">" & HighlightSearch(dr("RTC_ALIAS").ToString, searchval) & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sbuf.AppendLine("</Ul>")
@@ -228,7 +228,7 @@ Partial Public Class IP_IPAjaxRequest
             End If
 
             For Each dr As DataRow In dt.Rows
-                sbuf.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectRoomType('" & dr("RTC_DESC").ToString.Replace("'", "\'") & "','" & dr("RT_CODE") & "');"">" & HighlightSearch(dr("RTC_DESC").ToString, searchval) & "</a><i style=""width:50px; float:left"">" & dr("RTC_ALIAS").ToString & "</i><div class=""Clear""></div> </li>")
+                sbuf.AppendLine("<li><a style=""width:60%; float:left"" href='javascript:void(0)' onclick=""javascript:SelectRoomType('" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "');"">" & HighlightSearch(dr("RTC_DESC").ToString, searchval) & "</a><i style=""width:50px; float:left"">" & HttpUtility.HtmlEncode(dr("RTC_ALIAS").ToString) & "</i><div class=""Clear""></div> </li>")
             Next
             If dt.Rows.Count > 0 Then
                 sbuf.AppendLine("</Ul>")
@@ -242,8 +242,7 @@ Partial Public Class IP_IPAjaxRequest
     End Sub
 
     Private Function HighlightSearch(ByVal text As String, ByVal searchval As String) As String
-        Dim highlighted As String = "<span style='color:red'>" & HttpUtility.HtmlEncode(searchval) & "</span>"
-        Return Regex.Replace(text, Regex.Escape(searchval), Function(m As Match) highlighted, RegexOptions.IgnoreCase)
+        Return HighlightSearchText(text, searchval)
     End Function
 
 End Class

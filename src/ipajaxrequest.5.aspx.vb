@@ -21,7 +21,7 @@ Partial Class IP_IPAjaxRequest
         Dim lastIndex As Integer = 0
         For Each m As Match In Regex.Matches(text, Regex.Escape(searchval), RegexOptions.IgnoreCase)
             sb.Append(HttpUtility.HtmlEncode(text.Substring(lastIndex, m.Index - lastIndex)))
-            sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(searchval)).Append("</span>")
+            sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(m.Value)).Append("</span>")
             lastIndex = m.Index + m.Length
         Next
         sb.Append(HttpUtility.HtmlEncode(text.Substring(lastIndex)))
@@ -50,7 +50,7 @@ Partial Class IP_IPAjaxRequest
                 sSQLstrBuild.AppendLine("</thead>")
                 sSQLstrBuild.AppendLine("<tbody>")
                 For Each row As DataRow In dtbed.Rows
-                    sSQLstrBuild.AppendLine("<tr class='bedrow' style='cursor:pointer; border-bottom:1px solid #e1e1e1' onclick=""javascript:SelectBed('" + row.Item("BDC_NO").ToString.Replace("'", "\'") + "','" & row.Item("BD_CODE") & "','" & row.Item("RTC_DESC") & "','" & row.Item("RT_CODE") & "');""><td class='trclassUOM'>" & HighlightSearchText(row.Item("BDC_NO").ToString, searchval) & "</td><td class='trclassUOM'><span>" & HighlightSearchText(row.Item("NSC_ALIAS").ToString, searchval) & "</span></td><td class='trclassUOM'><span>" & HighlightSearchText(row.Item("RTC_DESC").ToString, searchval) & "</span></td>")
+                    sSQLstrBuild.AppendLine("<tr class='bedrow' style='cursor:pointer; border-bottom:1px solid #e1e1e1' onclick=""javascript:SelectBed('" + JsArg(row.Item("BDC_NO")) + "','" & JsArg(row.Item("BD_CODE")) & "','" & JsArg(row.Item("RTC_DESC")) & "','" & JsArg(row.Item("RT_CODE")) & "');""><td class='trclassUOM'>" & HighlightSearchText(row.Item("BDC_NO").ToString, searchval) & "</td><td class='trclassUOM'><span>" & HighlightSearchText(row.Item("NSC_ALIAS").ToString, searchval) & "</span></td><td class='trclassUOM'><span>" & HighlightSearchText(row.Item("RTC_DESC").ToString, searchval) & "</span></td>")
                     If (row.Item("BDC_VIPBED") = "Y") Then
                         sSQLstrBuild.AppendLine("<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div></td></tr>")
                     Else
@@ -92,7 +92,7 @@ Partial Class IP_IPAjaxRequest
                 sbstatebuild.AppendLine("<Ul>")
             End If
             For Each row As DataRow In dtState.Rows
-                sbstatebuild.AppendLine("<li><a href=""javascript:InsertState('" & row.Item("ST_DESC") & "','" & row.Item("ST_CODE") & "');"">" & HighlightSearchText(row.Item("ST_DESC").ToString(), sWord) & "</a></li>")
+                sbstatebuild.AppendLine("<li><a href=""javascript:InsertState('" & JsArg(row.Item("ST_DESC")) & "','" & JsArg(row.Item("ST_CODE")) & "');"">" & HighlightSearchText(row.Item("ST_DESC").ToString(), sWord) & "</a></li>")
             Next
             If dtState.Rows.Count > 0 Then
                 sbstatebuild.AppendLine("</Ul>")
@@ -119,7 +119,7 @@ Partial Class IP_IPAjaxRequest
                 sbstatebuild.AppendLine("<Ul>")
             End If
             For Each row As DataRow In dtState.Rows
-                sbstatebuild.AppendLine("<li><a href=""javascript:InsertAdmissionCategory('" & row.Item("RCC_DESC") & "','" & row.Item("RC_CODE") & "','" & row.Item("RCC_ALIAS") & "');"">" & HighlightSearchText(row.Item("RCC_DESC").ToString(), sWord) & "</a></li>")
+                sbstatebuild.AppendLine("<li><a href=""javascript:InsertAdmissionCategory('" & JsArg(row.Item("RCC_DESC")) & "','" & JsArg(row.Item("RC_CODE")) & "','" & JsArg(row.Item("RCC_ALIAS")) & "');"">" & HighlightSearchText(row.Item("RCC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If dtState.Rows.Count > 0 Then
                 sbstatebuild.AppendLine("</Ul>")
@@ -150,7 +150,7 @@ Partial Class IP_IPAjaxRequest
                     sbNSbuild.AppendLine("<Ul>")
                 End If
                 For Each row As DataRow In dtNS.Rows
-                    sbNSbuild.AppendLine("<li><a href=""javascript:InsertNursingStation('" & row.Item("nsc_desc") & "','" & row.Item("ns_code") & "','" & row.Item("nsc_alias") & "');"">" & HighlightSearchText(row.Item("nsc_desc").ToString(), sWord) & "</a></li>")
+                    sbNSbuild.AppendLine("<li><a href=""javascript:InsertNursingStation('" & JsArg(row.Item("nsc_desc")) & "','" & JsArg(row.Item("ns_code")) & "','" & JsArg(row.Item("nsc_alias")) & "');"">" & HighlightSearchText(row.Item("nsc_desc").ToString(), sWord) & "</a></li>")
                 Next
                 If dtNS.Rows.Count > 0 Then
                     sbNSbuild.AppendLine("</Ul>")
@@ -179,7 +179,7 @@ Partial Class IP_IPAjaxRequest
             End If
 
             For Each row As DataRow In dtRoomType.Rows
-                sbstatebuild.AppendLine("<li><a href=""javascript:InsertRoomType('" & row.Item("RTC_DESC") & "','" & row.Item("RT_CODE") & "');"">" & HighlightSearchText(row.Item("RTC_DESC").ToString(), searchval) & "</a></li>")
+                sbstatebuild.AppendLine("<li><a href=""javascript:InsertRoomType('" & JsArg(row.Item("RTC_DESC")) & "','" & JsArg(row.Item("RT_CODE")) & "');"">" & HighlightSearchText(row.Item("RTC_DESC").ToString(), searchval) & "</a></li>")
             Next
             If dtRoomType.Rows.Count > 0 Then
                 sbstatebuild.AppendLine("</Ul>")

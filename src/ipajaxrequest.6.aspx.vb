@@ -57,6 +57,7 @@ Partial Public Class IP_IPAjaxRequest
                 sb.AppendLine("<tbody>")
                 For Each dr As DataRow In dt.Rows
                     Dim occupStatus As String = ""
+                    Dim rowStart As Integer = sb.Length
                     classname = IIf(IsDBNull(dr("BDC_OCCUP")), "", dr("BDC_OCCUP"))
                     If dtvip.Rows.Count <> 0 Then
                         If dr("BDC_SHAREDBED") = "Y" Then
@@ -66,31 +67,31 @@ Partial Public Class IP_IPAjaxRequest
                             If dr("BDC_VIPBED") = "Y" And selectionStatus = "" Then
                                 If classname = "O" Then
                                     sb.AppendLine("<tr class='bedrow' style='cursor:pointer;  background-color:#7ebdf3; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                               dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                               "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                               "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
+                               JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                               "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                               "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span></td>" &
                                            "<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div> " & occupStatus & " </td>" & "</tr>")
 
                                 Else
                                     sb.AppendLine("<tr class='bedrow' style='cursor:pointer; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                               dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                               "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                               "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
+                               JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                               "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                               "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span></td>" &
                                            "<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div> " & occupStatus & " </td>" & "</tr>")
                                 End If
 
                             ElseIf selectionStatus <> "" Then
                                 If classname = "O" Then
                                     sb.AppendLine("<tr class='bedrow' style='cursor:pointer;  background-color:#7ebdf3; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                               dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                               "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                               "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span> " & occupStatus & " </td>")
+                               JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                               "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                               "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span> " & occupStatus & " </td>")
                                     If dr("BDC_VIPBED") = "Y" Then
                                         sb.AppendLine("<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div></td></tr>")
                                     Else
@@ -99,11 +100,11 @@ Partial Public Class IP_IPAjaxRequest
 
                                 Else
                                     sb.AppendLine("<tr class='bedrow' style='cursor:pointer; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                               dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                               "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                               "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span> " & occupStatus & " </td>")
+                               JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                               "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                               "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span> " & occupStatus & " </td>")
                                     If dr("BDC_VIPBED") = "Y" Then
                                         sb.AppendLine("<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div></td></tr>")
                                     Else
@@ -115,11 +116,11 @@ Partial Public Class IP_IPAjaxRequest
                             If dr("BDC_VIPBED") <> "Y" And selectionStatus = "" Then
                                 If classname = "O" Then
                                     sb.AppendLine("<tr class='bedrow' style='cursor:pointer;  background-color:#7ebdf3; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                                       dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                                       "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                                       "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                                       "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span> " & occupStatus & " </td>")
+                                       JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                                       "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                                       "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                                       "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span> " & occupStatus & " </td>")
                                     If dr("BDC_VIPBED") = "Y" Then
                                         sb.AppendLine("<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div></td></tr>")
                                     Else
@@ -127,11 +128,11 @@ Partial Public Class IP_IPAjaxRequest
                                     End If
                                 Else
                                     sb.AppendLine("<tr class='bedrow' style='cursor:pointer; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                                       dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                                       "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                                       "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                                       "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span> " & occupStatus & " </td>")
+                                       JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                                       "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                                       "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                                       "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span> " & occupStatus & " </td>")
                                     If dr("BDC_VIPBED") = "Y" Then
                                         sb.AppendLine("<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div></td></tr>")
                                     Else
@@ -141,11 +142,11 @@ Partial Public Class IP_IPAjaxRequest
                             ElseIf selectionStatus <> "" Then
                                 If classname = "O" Then
                                     sb.AppendLine("<tr class='bedrow' style='cursor:pointer;  background-color:#7ebdf3; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                               dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                               "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                               "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span> " & occupStatus & " </td>")
+                               JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                               "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                               "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span> " & occupStatus & " </td>")
                                     If dr("BDC_VIPBED") = "Y" Then
                                         sb.AppendLine("<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div></td></tr>")
                                     Else
@@ -154,11 +155,11 @@ Partial Public Class IP_IPAjaxRequest
 
                                 Else
                                     sb.AppendLine("<tr class='bedrow' style='cursor:pointer; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                               dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                               "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                               "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span> " & occupStatus & " </td>")
+                               JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                               "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                               "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span> " & occupStatus & " </td>")
                                     If dr("BDC_VIPBED") = "Y" Then
                                         sb.AppendLine("<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div></td></tr>")
                                     Else
@@ -171,11 +172,11 @@ Partial Public Class IP_IPAjaxRequest
 
                         If classname = "O" Then
                             sb.AppendLine("<tr class='bedrow' style='cursor:pointer; background-color:#7ebdf3; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                               dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                               "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                               "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span> " & occupStatus & " </td>")
+                               JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                               "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                               "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & " >" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td style='text-decoration: none;' class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td style='text-decoration: none;'  class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span> " & occupStatus & " </td>")
                             If dr("BDC_VIPBED") = "Y" Then
                                 sb.AppendLine("<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div></td></tr>")
                             Else
@@ -183,11 +184,11 @@ Partial Public Class IP_IPAjaxRequest
                             End If
                         Else
                             sb.AppendLine("<tr class='bedrow' style='cursor:pointer; border-bottom:1px solid #e1e1e1' tabindex='" & i & "' onclick=""javascript:InsertBed('" &
-                               dr("BDC_NO").ToString().Replace("'", "\'") & "','" & dr("BD_CODE") &
-                               "','" & dr("NS_CODE") & "','" & dr("NSC_DESC") & "','" & dr("RC_CODE") &
-                               "','" & dr("RCC_DESC") & "','" & dr("RT_CODE") & "','" & dr("RTC_DESC") & "','" & dr("BDC_ALLOWCATGCHANGE") & "','" & dr("BDC_SHAREDBED") & "');""" & ">" &
-                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & Regex.Replace(dr("BDC_NO").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("NSC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span></td>" &
-                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & Regex.Replace(dr("RTC_ALIAS").ToString(), searchval.Replace(".", "\."), "<span style='color:red'>" + searchval + "</span>", RegexOptions.IgnoreCase) & "</span> " & occupStatus & " </td>")
+                               JsArg(dr("BDC_NO")) & "','" & JsArg(dr("BD_CODE")) &
+                               "','" & JsArg(dr("NS_CODE")) & "','" & JsArg(dr("NSC_DESC")) & "','" & JsArg(dr("RC_CODE")) &
+                               "','" & JsArg(dr("RCC_DESC")) & "','" & JsArg(dr("RT_CODE")) & "','" & JsArg(dr("RTC_DESC")) & "','" & JsArg(dr("BDC_ALLOWCATGCHANGE")) & "','" & JsArg(dr("BDC_SHAREDBED")) & "');""" & ">" &
+                               "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & ">" & HighlightSearchText(dr("BDC_NO").ToString(), searchval) & "</td>" & "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("NSC_ALIAS").ToString(), searchval) & "</span></td>" &
+                                           "<td class='trclassUOM' tabindex='" & i & "' id=row_" & rowcnt & "><span>" & HighlightSearchText(dr("RTC_ALIAS").ToString(), searchval) & "</span> " & occupStatus & " </td>")
                             If dr("BDC_VIPBED") = "Y" Then
                                 sb.AppendLine("<td style='text-align:center'><div id='viplegend' class='VIP'>VIP</div></td></tr>")
                             Else
@@ -196,16 +197,18 @@ Partial Public Class IP_IPAjaxRequest
                         End If
                     End If
 
+                    ' Only a bed that was drawn takes the next row number.
+                    If sb.Length > rowStart Then i = i + 1 : rowcnt = rowcnt + 1
                 Next
                 If dt.Rows.Count > 0 Then
 
-                    sb.AppendLine("</Ul>")
+                    sb.AppendLine("</tbody></table>")
                 End If
                 Response.Write(sb.ToString())
             Else
 
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
                 Response.Write(sb.ToString())
             End If

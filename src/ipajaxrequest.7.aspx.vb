@@ -25,7 +25,7 @@ Partial Class IP_IPAjaxRequest
                 stringval.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In id.Rows
-                stringval.AppendLine("<li><a href=""javascript:InsertDoctor('" & dr("DOC_NAME") & "','" & dr("DO_CODE") & "');"">" & HighlightMatch(dr("DOC_NAME").ToString(), searchval) & "</a></li>")
+                stringval.AppendLine("<li><a href=""javascript:InsertDoctor('" & JsArg(dr("DOC_NAME")) & "','" & JsArg(dr("DO_CODE")) & "');"">" & HighlightMatch(dr("DOC_NAME").ToString(), searchval) & "</a></li>")
             Next
             If id.Rows.Count > 0 Then
                 stringval.AppendLine("</Ul>")
@@ -47,7 +47,7 @@ Partial Class IP_IPAjaxRequest
                 stringval.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In id.Rows
-                stringval.AppendLine("<li><a href=""javascript:InsertSearchDoctor('" & dr("DOC_NAME") & "','" & dr("DO_CODE") & "');"">" & HighlightMatch(dr("DOC_NAME").ToString(), searchval) & "</a></li>")
+                stringval.AppendLine("<li><a href=""javascript:InsertSearchDoctor('" & JsArg(dr("DOC_NAME")) & "','" & JsArg(dr("DO_CODE")) & "');"">" & HighlightMatch(dr("DOC_NAME").ToString(), searchval) & "</a></li>")
             Next
             If id.Rows.Count > 0 Then
                 stringval.AppendLine("</Ul>")
@@ -69,7 +69,7 @@ Partial Class IP_IPAjaxRequest
                 stringval.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In id.Rows
-                stringval.AppendLine("<li><a href=""javascript:InsertAdmissionType('" & dr("ADC_DESCRIPTION") & "','" & dr("AD_CODE") & "');"">" & HighlightMatch(dr("ADC_DESCRIPTION").ToString(), searchval) & "</a></li>")
+                stringval.AppendLine("<li><a href=""javascript:InsertAdmissionType('" & JsArg(dr("ADC_DESCRIPTION")) & "','" & JsArg(dr("AD_CODE")) & "');"">" & HighlightMatch(dr("ADC_DESCRIPTION").ToString(), searchval) & "</a></li>")
             Next
             If id.Rows.Count > 0 Then
                 stringval.AppendLine("</Ul>")
@@ -92,7 +92,7 @@ Partial Class IP_IPAjaxRequest
                 stringval.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In id.Rows
-                stringval.AppendLine("<li><a href=""javascript:InsertReasonForAdmission('" & dr("RSC_DESC") & "','" & dr("RS_CODE") & "','" & dr("RSN_DAYS") & "');"">" & HighlightMatch(dr("RSC_DESC").ToString(), searchval) & "</a></li>")
+                stringval.AppendLine("<li><a href=""javascript:InsertReasonForAdmission('" & JsArg(dr("RSC_DESC")) & "','" & JsArg(dr("RS_CODE")) & "','" & JsArg(dr("RSN_DAYS")) & "');"">" & HighlightMatch(dr("RSC_DESC").ToString(), searchval) & "</a></li>")
             Next
             If id.Rows.Count > 0 Then
                 stringval.AppendLine("</Ul>")
@@ -114,7 +114,7 @@ Partial Class IP_IPAjaxRequest
                 strval.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dtresult.Rows
-                strval.AppendLine("<li><a href=""javascript:InsertSpouceRelation('" & dr("RELATIONCODE") & "','" & dr("RELATIONSHIP") & "');"">" & HighlightMatch(dr("RELATIONSHIP").ToString(), sWord) & "</a></li>")
+                strval.AppendLine("<li><a href=""javascript:InsertSpouceRelation('" & JsArg(dr("RELATIONCODE")) & "','" & JsArg(dr("RELATIONSHIP")) & "');"">" & HighlightMatch(dr("RELATIONSHIP").ToString(), sWord) & "</a></li>")
             Next
             If dtresult.Rows.Count > 0 Then
                 strval.AppendLine("</Ul>")
@@ -136,7 +136,7 @@ Partial Class IP_IPAjaxRequest
                 strval.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dtresult.Rows
-                strval.AppendLine("<li><a href=""javascript:InsertPackage('" & dr("PKC_DESC") & "','" & dr("PK_CODE") & "','" & dr("Amount") & "');"">" & HighlightMatch(dr("PKC_DESC").ToString(), sWord) & "</a></li>")
+                strval.AppendLine("<li><a href=""javascript:InsertPackage('" & JsArg(dr("PKC_DESC")) & "','" & JsArg(dr("PK_CODE")) & "','" & JsArg(dr("Amount")) & "');"">" & HighlightMatch(dr("PKC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If dtresult.Rows.Count > 0 Then
                 strval.AppendLine("</Ul>")
@@ -159,7 +159,7 @@ Partial Class IP_IPAjaxRequest
                 strval.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dtresult.Rows
-                strval.AppendLine("<li><a href=""javascript:InsertPtScheme('" & dr("SC_CODE") & "','" & dr("SCC_DESC") & "');"">" & HighlightMatch(dr("SCC_DESC").ToString(), sWord) & "</a></li>")
+                strval.AppendLine("<li><a href=""javascript:InsertPtScheme('" & JsArg(dr("SC_CODE")) & "','" & JsArg(dr("SCC_DESC")) & "');"">" & HighlightMatch(dr("SCC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If dtresult.Rows.Count > 0 Then
                 strval.AppendLine("</Ul>")
@@ -180,7 +180,7 @@ Partial Class IP_IPAjaxRequest
                 stringval.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In id.Rows
-                stringval.AppendLine("<li><a href=""javascript:InsertID('" & dr("ID_CODE") & "','" & dr("IDC_DESC") & "');"">" & HighlightMatch(dr("IDC_DESC").ToString(), searchval) & "</a></li>")
+                stringval.AppendLine("<li><a href=""javascript:InsertID('" & JsArg(dr("ID_CODE")) & "','" & JsArg(dr("IDC_DESC")) & "');"">" & HighlightMatch(dr("IDC_DESC").ToString(), searchval) & "</a></li>")
             Next
             If id.Rows.Count > 0 Then
                 stringval.AppendLine("</Ul>")
@@ -201,7 +201,7 @@ Partial Class IP_IPAjaxRequest
                 strval.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dtresult.Rows
-                strval.AppendLine("<li><a href=""javascript:InsertDescription('" & dr("PtC_DESCRIPTION") & "','" & dr("PtC_CODE") & "');"">" & HighlightMatch(dr("PtC_DESCRIPTION").ToString(), sWord) & "</a></li>")
+                strval.AppendLine("<li><a href=""javascript:InsertDescription('" & JsArg(dr("PtC_DESCRIPTION")) & "','" & JsArg(dr("PtC_CODE")) & "');"">" & HighlightMatch(dr("PtC_DESCRIPTION").ToString(), sWord) & "</a></li>")
             Next
             If dtresult.Rows.Count > 0 Then
                 strval.AppendLine("</Ul>")
@@ -224,7 +224,7 @@ Partial Class IP_IPAjaxRequest
                 sstring.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In idSeries.Rows
-                sstring.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:Insertcategory('" & dr("PCC_DESC").ToString.Replace("'", "\'") & "','" & dr("PC_CODE") & "');"">" & HighlightMatch(dr("PCC_DESC").ToString(), seachval) & "</a></li>")
+                sstring.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:Insertcategory('" & JsArg(dr("PCC_DESC")) & "','" & JsArg(dr("PC_CODE")) & "');"">" & HighlightMatch(dr("PCC_DESC").ToString(), seachval) & "</a></li>")
             Next
             If idSeries.Rows.Count > 0 Then
                 sstring.AppendLine("</Ul>")
@@ -237,12 +237,12 @@ Partial Class IP_IPAjaxRequest
     End Sub
 
     Private Shared Function HighlightMatch(ByVal text As String, ByVal searchval As String) As String
-        Dim marked As String = "<span style='color:red'>" & HttpUtility.HtmlEncode(searchval) & "</span>"
+        If String.IsNullOrEmpty(searchval) Then Return HttpUtility.HtmlEncode(text)
         Dim sb As New StringBuilder()
         Dim last As Integer = 0
         For Each m As Match In Regex.Matches(text, Regex.Escape(searchval), RegexOptions.IgnoreCase)
             sb.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-            sb.Append(marked)
+            sb.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(m.Value) & "</span>")
             last = m.Index + m.Length
         Next
         sb.Append(HttpUtility.HtmlEncode(text.Substring(last)))

@@ -85,14 +85,14 @@ Partial Public Class IP_IPAjaxRequest
                     Else
                         sb.AppendLine("<tr class='searchclick'>")
                     End If
-                    sb.AppendLine("<td style='text-align: left;'>" & iRow & " <input type='hidden' runat='server' id='ipnosearchhidden' value=" & dr("IP_NO") & " /><input type='hidden' runat='server' id='docodesearchhidden' value=" & dr("DO_CODE") & " /><input type='hidden' runat='server' id='admdatesearchhidden' value=" & dr("IPD_DATE") & " /><input type='hidden' runat='server' id='ptnosearchhidden' value=" & dr("PT_NO") & " /> </td>")
+                    sb.AppendLine("<td style='text-align: left;'>" & iRow & " <input type='hidden' runat='server' id='ipnosearchhidden' value='" & HttpUtility.HtmlEncode(dr("IP_NO").ToString()) & "' /><input type='hidden' runat='server' id='docodesearchhidden' value='" & HttpUtility.HtmlEncode(dr("DO_CODE").ToString()) & "' /><input type='hidden' runat='server' id='admdatesearchhidden' value='" & HttpUtility.HtmlEncode(dr("IPD_DATE").ToString()) & "' /><input type='hidden' runat='server' id='ptnosearchhidden' value='" & HttpUtility.HtmlEncode(dr("PT_NO").ToString()) & "' /> </td>")
                     sb.AppendLine("<td style='text-align: left;'>" & genF.GetDateString(CDate(dr("IPD_DATE")), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
-                    sb.AppendLine("<td style='text-align: left;'>" & dr("IP_NO") & "</td>")
-                    sb.AppendLine("<td style='text-align: left;'>" & dr("PT_NO") & "</td>")
-                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & dr("SACALIAS").ToString().Replace(".", "") & "." & StrConv(dr("PTC_PTNAME"), VbStrConv.ProperCase) & " </td>")
-                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & "Dr." & StrConv(dr("DOC_NAME"), VbStrConv.ProperCase) & "</td>")
-                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & dr("INC_DESC") & "</td>")
-                    sb.AppendLine("<td class='IpTableField' style='text-align: left;'>" & dr("CUC_NAME") & "</td>")
+                    sb.AppendLine("<td style='text-align: left;'>" & HttpUtility.HtmlEncode(dr("IP_NO").ToString()) & "</td>")
+                    sb.AppendLine("<td style='text-align: left;'>" & HttpUtility.HtmlEncode(dr("PT_NO").ToString()) & "</td>")
+                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & HttpUtility.HtmlEncode(dr("SACALIAS").ToString().Replace(".", "") & "." & StrConv(dr("PTC_PTNAME"), VbStrConv.ProperCase)) & " </td>")
+                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & "Dr." & HttpUtility.HtmlEncode(StrConv(dr("DOC_NAME").ToString(), VbStrConv.ProperCase)) & "</td>")
+                    sb.AppendLine("<td class='IpTableField' style='text-align: left; '>" & HttpUtility.HtmlEncode(dr("INC_DESC").ToString()) & "</td>")
+                    sb.AppendLine("<td class='IpTableField' style='text-align: left;'>" & HttpUtility.HtmlEncode(dr("CUC_NAME").ToString()) & "</td>")
                     sb.AppendLine("</tr>")
                 Next
                 sb.AppendLine("        </tbody>")
@@ -143,12 +143,12 @@ Partial Public Class IP_IPAjaxRequest
 
                 For Each dr As DataRow In dtRmAlt.Rows
                     sb.AppendLine("<tr>")
-                    sb.AppendLine(" <td style='width: 10%; padding-left:1%'>" & IIf(IsDBNull(dr("RTC_DESC").ToString()), "", dr("RTC_DESC")) & "</td>")
-                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>" & IIf(IsDBNull(dr("PT_NO").ToString()), "", dr("PT_NO")) & "</td>")
-                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>" & IIf(IsDBNull(dr("sacalias").ToString()), "", dr("sacalias").ToString().Replace(".", "")) & ". " & IIf(IsDBNull(dr("PTC_PTNAME")), "", StrConv(dr("PTC_PTNAME"), VbStrConv.ProperCase)) & "</td>")
+                    sb.AppendLine(" <td style='width: 10%; padding-left:1%'>" & HttpUtility.HtmlEncode(IIf(IsDBNull(dr("RTC_DESC").ToString()), "", dr("RTC_DESC"))) & "</td>")
+                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>" & HttpUtility.HtmlEncode(IIf(IsDBNull(dr("PT_NO").ToString()), "", dr("PT_NO"))) & "</td>")
+                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>" & HttpUtility.HtmlEncode(IIf(IsDBNull(dr("sacalias").ToString()), "", dr("sacalias").ToString().Replace(".", ""))) & ". " & HttpUtility.HtmlEncode(If(IsDBNull(dr("PTC_PTNAME")), "", StrConv(dr("PTC_PTNAME"), VbStrConv.ProperCase))) & "</td>")
                     sb.AppendLine(" <td style='width: 10%; padding-left:1%'>" & CDate(dr("BKD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
                     sb.AppendLine(" <td style='width: 10%; padding-left:1%'>" & CDate(dr("BKD_BOOKING")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
-                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>Dr." & IIf(IsDBNull(dr("DOC_NAME").ToString()), "", StrConv(dr("DOC_NAME"), VbStrConv.ProperCase)) & "</td>")
+                    sb.AppendLine(" <td style='width: 20%; padding-left:1%'>Dr." & HttpUtility.HtmlEncode(If(IsDBNull(dr("DOC_NAME")), "", StrConv(dr("DOC_NAME"), VbStrConv.ProperCase))) & "</td>")
                     sb.AppendLine(" <td style='width: 20%; padding-left:1%'><input type='hidden' runat='server' class='bkslno' value='" & dr("BK_SLNO") & "'/>")
                     If dr("BKC_CANCEL") <> "C" Then
                         sb.AppendLine(" <select id='Rptstatusselect' class='statRpt' runat='server' style='width:110px' >")
@@ -222,6 +222,8 @@ Partial Public Class IP_IPAjaxRequest
 
                     If Not (dr("Cr_Name").ToString().Equals("null")) Then
                         sb.AppendLine("<tr tabindex='" & iRow & "'>" & "<td class='trclassUOM' tabindex='" & iRow & "' id=row_" & iCnt & "><a href='javascript:void(0)'  style='text-decoration: none' onclick=""javascript:InsertCurrency('" & JsArg(dr("Cr_Code")) & "','" & JsArg(dr("Cr_Rate")) & "','" & JsArg(dr("Cr_Name")) & "','" & JsArg(dr("Cr_Notation")) & "');"">" + HighlightMatch(dr("Cr_Name").ToString, seachval) & "</a></td>" & "<td class='trclassUOM' tabindex='" & iRow & "' id=row_" & iCnt & "><spab    onclick=""javascript:InsertCurrency('" & JsArg(dr("Cr_Code")) & "','" & JsArg(dr("Cr_Rate")) & "','" & JsArg(dr("Cr_Name")) & "','" & JsArg(dr("Cr_Notation")) & "');"">" + HighlightMatch(dr("Cr_Rate").ToString, seachval) & "</span></td></tr>")
+                        iRow = iRow + 1
+                        iCnt = iCnt + 1
                     End If
                 Next
                 sb.AppendLine("</tbody>")
@@ -273,7 +275,7 @@ Partial Public Class IP_IPAjaxRequest
     End Sub
 
     Private Shared Function JsArg(ByVal value As Object) As String
-        Return System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
+        Return System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(value)).Replace("%", "\u0025"))
     End Function
 
 
