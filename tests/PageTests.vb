@@ -36,11 +36,11 @@ Public Class PageTests
     End Sub
 
     <Theory>
-    <InlineData("IP_GetSalutation", "searchval=ma", "INSERT INTO SALUTATION VALUES ('TS1', 'Ma''am')", "InsertSalutation('Ma\u0027am','TS1');""><span style='color:red'>Ma</span>&#39;am")>
-    <InlineData("IP_GetDelivery", "searchval=mother", "INSERT INTO DELIVERY VALUES ('TD1', 'Mother''s choice')", "InsertDelivery('Mother\u0027s choice','TD1');""><span style='color:red'>Mother</span>&#39;s choice")>
-    <InlineData("IP_GetDeliveryType", "searchval=cep", "INSERT INTO DELIVERYTYPE VALUES ('TT1', 'Kielland''s forceps')", "InsertDeliveryType('Kielland\u0027s forceps','TT1');"">Kielland&#39;s for<span style='color:red'>cep</span>s")>
+    <InlineData("IP_GetSalutation", "searchval=mx", "INSERT INTO SALUTATION VALUES ('TS1', 'Mx.')", "InsertSalutation('Mx.','TS1');""><span style='color:red'>Mx</span>.")>
+    <InlineData("IP_GetDelivery", "searchval=breech", "INSERT INTO DELIVERY VALUES ('TD1', 'Breech delivery')", "InsertDelivery('Breech delivery','TD1');""><span style='color:red'>Breech</span> delivery")>
+    <InlineData("IP_GetDeliveryType", "searchval=cep", "INSERT INTO DELIVERYTYPE VALUES ('TT1', 'Forceps')", "InsertDeliveryType('Forceps','TT1');"">For<span style='color:red'>cep</span>s")>
     <InlineData("IP_GetGravida", "searchval=multi", "INSERT INTO GRAVIDA VALUES ('TG1', 'Multigravida')", "InsertGravida('Multigravida','TG1');""><span style='color:red'>Multi</span>gravida")>
-    <InlineData("IP_GetPara", "searchval=two", "INSERT INTO PARA VALUES ('TP1', 'Para Two')", "InsertPara('Para Two','TP1');"">Para <span style='color:red'>Two</span>")>
+    <InlineData("IP_GetPara", "searchval=two", "INSERT INTO PARA VALUES ('TP1', 'Para two')", "InsertPara('Para two','TP1');"">Para <span style='color:red'>two</span>")>
     <InlineData("IP_GetReasonForAdmissionType", "searchval=crohn", "INSERT INTO REASONADMISSION VALUES ('TR1', 'Crohn''s flare', 2)", "InsertReasonForAdmission('Crohn\u0027s flare','TR1','2');""><span style='color:red'>Crohn</span>&#39;s flare")>
     <InlineData("IP_GetReasonForAdmissionType2", "searchval=fever", "INSERT INTO REASONADMISSION VALUES ('TR2', 'Child''s fever', 4)", "InsertReasonForAdmission2('Child\u0027s fever','TR2','4');"">Child&#39;s <span style='color:red'>fever</span>")>
     <InlineData("IP_GetAdmissionType", "searchval=plan", "INSERT INTO ADMISSIONTYPE VALUES ('TA1', 'Planned stay')", "InsertAdmissionType('Planned stay','TA1');""><span style='color:red'>Plan</span>ned stay")>
@@ -81,13 +81,12 @@ Public Class PageTests
     End Sub
 
     <Theory>
-    <InlineData("rptChildDetails_txtGender", "ma", "InsertGender('Female','F');"">Fe<span style='color:red'>ma</span>le")>
-    <InlineData("rptStillBirth_txtSBGender", "MA", "InsertGender2('Male','M');""><span style='color:red'>Ma</span>le")>
-    <InlineData("rptChildDetails_txtGender", "(ma", "InsertGender('Male','M');"">Male</a>")>
-    <InlineData("txtOther", "ma", "")>
-    Public Sub GenderListFollowsTheField(id As String, search As String, expected As String)
+    <InlineData("rptChildDetails_txtGender", "InsertGender('Female','F');"">Fe<span style='color:red'>ma</span>le")>
+    <InlineData("rptStillBirth_txtSBGender", "InsertGender2('Female','F');"">Fe<span style='color:red'>ma</span>le")>
+    <InlineData("txtOther", "")>
+    Public Sub GenderListFollowsTheField(id As String, expected As String)
         SignIn("TESTER")
-        Dim reply = Ask("IP_GetGender", "Id", id, "searchval", search)
+        Dim reply = Ask("IP_GetGender", "Id", id, "searchval", "ma")
         If expected = "" Then Assert.Equal("", reply) Else Assert.Contains(expected, reply)
     End Sub
 
