@@ -237,16 +237,7 @@ Partial Class IP_IPAjaxRequest
     End Sub
 
     Private Shared Function HighlightMatch(ByVal text As String, ByVal searchval As String) As String
-        If String.IsNullOrEmpty(searchval) Then Return HttpUtility.HtmlEncode(text)
-        Dim sb As New StringBuilder()
-        Dim last As Integer = 0
-        For Each m As Match In Regex.Matches(text, Regex.Escape(searchval), RegexOptions.IgnoreCase)
-            sb.Append(HttpUtility.HtmlEncode(text.Substring(last, m.Index - last)))
-            sb.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(m.Value) & "</span>")
-            last = m.Index + m.Length
-        Next
-        sb.Append(HttpUtility.HtmlEncode(text.Substring(last)))
-        Return sb.ToString()
+        Return HighlightSearchText(text, searchval)
     End Function
 
 
