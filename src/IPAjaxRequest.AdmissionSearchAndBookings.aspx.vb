@@ -112,17 +112,14 @@ Partial Public Class IP_IPAjaxRequest
         End If
     End Sub
 
-    Public Sub RoomAlotmnt()
+    Public Sub RoomAllotment()
         Dim genF As New GenFunction
         Dim sb As New StringBuilder
         Dim dtRmAlt As New DataTable
         Dim Fromdate As Date
         Dim Todate As Date
-        Dim BBL As New Cylaza.Mediware.CAS.Domain.IPHeadBLL
-        Dim nres As String = ""
 
         Dim RmAlt As New Cylaza.Mediware.CAS.Domain.RoomAllotmentBLL
-        Dim str As String = ""
 
         Try
             genF.ConvertToDate(Request("fdate"), Fromdate, "dd/MM/yyyy")

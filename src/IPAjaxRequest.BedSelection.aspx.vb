@@ -26,9 +26,8 @@ Partial Public Class IP_IPAjaxRequest
 
     Private Sub IP_GetBed(ByVal rtcode As String, ByVal nscode As String, ByVal mhcode As String,
                        ByVal selectionStatus As String, ByVal roomcatcode As String, ByVal blockedStatus As String, ByVal searchval As String, ByVal ptno As String)
-        Dim objGenFu_IP_GetBed As GenFunction = New GenFunction
+        Dim objGen As New GenFunction
 
-        Dim objSetting As New SettingsBLL
         Dim objIPAdmissionBLL As New IPAdmissionBLL
         Dim dt As New DataTable
         Dim dtvip As New DataTable
@@ -37,7 +36,6 @@ Partial Public Class IP_IPAjaxRequest
         Dim rowcnt As Integer = 0
 
         Dim i As Integer = 0
-        Dim vipstring As String = ""
         Try
             dtvip = objIPAdmissionBLL.checkvip(ptno)
             dt = objIPAdmissionBLL.GettingBedDetails(rtcode, nscode, mhcode,
@@ -213,7 +211,7 @@ Partial Public Class IP_IPAjaxRequest
                 Response.Write(sb.ToString())
             End If
         Catch ex As Exception
-            objGenFu_IP_GetBed.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 

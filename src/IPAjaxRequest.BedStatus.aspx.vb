@@ -24,7 +24,7 @@ Partial Class IP_IPAjaxRequest
         Dim GF As New GenFunction
         Try
             Dim DtBedStatus As New DataTable
-            Dim IPDrugBLL As New IPBedStatusBLL
+            Dim BedStatusBLL As New IPBedStatusBLL
             Dim IPAdmiss As New IPAdmissionBLL
             Dim SettingsBLL As New SettingsBLL
             Dim HospitalSettingsDto As New HospitalSettingsDto
@@ -78,9 +78,9 @@ Partial Class IP_IPAjaxRequest
                     whereCond = " and BED.BDC_OCCUP='" & RcCatCode.Replace("'", "''") & "'"
                 End If
 
-                DtBedStatus = IPDrugBLL.GetBedStatus(NSCode, whereCond, "Y")
+                DtBedStatus = BedStatusBLL.GetBedStatus(NSCode, whereCond, "Y")
             Else
-                DtBedStatus = IPDrugBLL.GetBedStatus(NSCode, , "Y")
+                DtBedStatus = BedStatusBLL.GetBedStatus(NSCode, , "Y")
             End If
             ' The list runs to 23:59:59 today (tomorrow minus one second).
             DtIPLIST = IPAdmiss.GetIPList(Date.Today.AddDays(1).AddSeconds(-1), NSCode, "", HospitalSettingsDto.DichargeHours, , "BS")
@@ -108,7 +108,6 @@ Partial Class IP_IPAjaxRequest
                             statusclass = "Multiple"
                         Case "O"
                             statusclass = "occupied"
-                            Dim ByStander As Boolean = False
                             ' A single-occupied bed that has any bystander row is shown as
                             ' Bystander. RoomCount goes up once per bed, not once per bystander.
                             Dim DR_Bystanders() As DataRow = DtIPLIST.Select("BD_CODE='" & DR("BD_CODE") & "' And Rmc_Occupby = 'B' ")
@@ -136,7 +135,6 @@ Partial Class IP_IPAjaxRequest
                             statusclass = "Blocking"
                             Exit Select
                         Case Else
-                            Dim ByStander As Boolean = False
                             Dim DR_Bystanders() As DataRow = DtIPLIST.Select("BD_CODE='" & DR("BD_CODE") & "' And Rmc_Occupby = 'B' ")
                             If DR_Bystanders.Count > 0 Then
                                 statusclass = "Bystander"
@@ -212,7 +210,6 @@ Partial Class IP_IPAjaxRequest
                 ' One hidden line is added per list row for the bed, so every occupant and
                 ' bystander is included. Both branches close the bed div.
                 If DtIPLIST.Select("BD_CODE='" & DR("BD_CODE") & "'").Count > 0 Then
-                    dtPT = New DataTable
                     dtPT = DtIPLIST.Select("BD_CODE='" & DR("BD_CODE") & "'").CopyToDataTable
 
                     For Each drpt As DataRow In dtPT.Rows
@@ -233,7 +230,6 @@ Partial Class IP_IPAjaxRequest
             DoWork.AppendLine("</div>")
             DoWork.AppendLine("</div>")
             DoWork.AppendLine("</div>")
-            Dim RcName As String = ""
             Dim count As Integer
             DoWork.AppendLine("   <div id='DivRightSummary' class='LGShadow'>                  ")
             DoWork.AppendLine(" 	<h1 style='margin-top: 0px;'>Summary Information</h1>             ")

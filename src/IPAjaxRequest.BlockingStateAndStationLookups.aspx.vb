@@ -30,12 +30,11 @@ Partial Class IP_IPAjaxRequest
 
 #Region "GetBedForBlocking"
     Private Sub IP_GetBedForBlocking(ByVal rtcode As String, ByVal searchval As String)
-        Dim IPAdmBL_hcbed As IPAdmissionBLL = New IPAdmissionBLL()
+        Dim IPAdmBL As New IPAdmissionBLL()
         Dim sSQLstrBuild As StringBuilder = New StringBuilder()
         Dim dtbed As New DataTable()
         Try
-            Dim BdcNo As String = ""
-            dtbed = IPAdmBL_hcbed.RMBlockGetBed(searchval, rtcode)
+            dtbed = IPAdmBL.RMBlockGetBed(searchval, rtcode)
 
             If dtbed.Rows.Count > 0 And Not IsNothing(dtbed) Then
                 sSQLstrBuild.AppendLine("<table class='clsDict'  cellspacing='0' cellpadding='3px' rules='none' style='width:100%; margin-left:none;' id='TblAutocomplteUOM' tabindex='0' >")
@@ -82,7 +81,6 @@ Partial Class IP_IPAjaxRequest
 #Region "GetState"
     Private Sub IP_StateList(ByVal sWord As String, ByVal nccode As String)
         Dim objGen As New GenFunction()
-        Dim ObjSetBLL As New SettingsBLL()
         Dim IPAdmBL_st As New IPAdmissionBLL()
         Dim dtState As New DataTable()
         Dim sbstatebuild As New StringBuilder()
@@ -109,7 +107,6 @@ Partial Class IP_IPAjaxRequest
 #Region "GetAdmissionCategory"
     Private Sub IP_GetAdmissionCategory(ByVal sWord As String)
         Dim objGen As New GenFunction()
-        Dim ObjSetBLL As New SettingsBLL()
         Dim IPAdmBL_st As New IPAdmissionBLL()
         Dim dtState As New DataTable()
         Dim sbstatebuild As New StringBuilder()
@@ -137,12 +134,9 @@ Partial Class IP_IPAjaxRequest
 #Region "GetNursingStation"
     Private Sub IP_GetNursingStation(ByVal mhcode As String, ByVal sWord As String)
         Dim objGen As New GenFunction()
-        Dim ObjSetBLL As New SettingsBLL()
         Dim IPAdmBL_st As New IPAdmissionBLL()
         Dim dtNS As New DataTable()
         Dim sbNSbuild As New StringBuilder()
-        Dim NSDesc As String = ""
-        Dim NSAlias As String = ""
         Try
             dtNS = IPAdmBL_st.GettingNursingStation(mhcode, sWord)
             If dtNS.Rows.Count > 0 Then
@@ -167,11 +161,9 @@ Partial Class IP_IPAjaxRequest
 #Region "GetRoomType"
     Private Sub IP_GetRoomType(ByVal rccode As String, ByVal mhcode As String, Optional ByVal ptno As String = "", Optional ByVal blockedstats As String = "", Optional ByVal bookedroomtype As String = "", Optional ByVal nscode As String = "", Optional ByVal searchval As String = "")
         Dim objGen As New GenFunction()
-        Dim ObjSetBLL As New SettingsBLL()
         Dim IPAdmBL As New IPAdmissionBLL()
         Dim dtRoomType As New DataTable()
         Dim sbstatebuild As New StringBuilder()
-        Dim remarks As String = ""
         Try
             dtRoomType = IPAdmBL.GetRoomType(rccode, mhcode, ptno, bookedroomtype, blockedstats, nscode, "", "")
             If dtRoomType.Rows.Count > 0 Then

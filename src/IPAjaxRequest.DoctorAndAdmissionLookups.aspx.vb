@@ -15,7 +15,6 @@ Partial Class IP_IPAjaxRequest
 #Region "IP Petty Cash"
     Private Sub IP_GetDoctor(ByVal mhcode As String, ByVal searchval As String)
         Dim objGenFun As New GenFunction
-        Dim objSysSettings As New SettingsBLL()
         Dim IPAdmissionBLL As New IPAdmissionBLL()
         Dim id As New DataTable
         Dim stringval As New StringBuilder()
@@ -37,7 +36,6 @@ Partial Class IP_IPAjaxRequest
     End Sub
     Private Sub IP_GetSearchDoctor(ByVal mhcode As String, ByVal searchval As String)
         Dim objGenFun As New GenFunction
-        Dim objSysSettings As New SettingsBLL()
         Dim IPAdmissionBLL As New IPAdmissionBLL()
         Dim id As New DataTable
         Dim stringval As New StringBuilder()
@@ -59,7 +57,6 @@ Partial Class IP_IPAjaxRequest
     End Sub
     Private Sub IP_GetAdmissionType(ByVal searchval As String)
         Dim objGenFun As New GenFunction
-        Dim objSysSettings As New SettingsBLL()
         Dim IPAdmissionBLL As New IPAdmissionBLL()
         Dim id As New DataTable
         Dim stringval As New StringBuilder()
@@ -82,7 +79,6 @@ Partial Class IP_IPAjaxRequest
 
     Private Sub IP_GetReasonForAdmissionType(ByVal searchval As String)
         Dim objGenFun As New GenFunction
-        Dim objSysSettings As New SettingsBLL()
         Dim IPAdmissionBLL As New IPAdmissionBLL()
         Dim id As New DataTable
         Dim stringval As New StringBuilder()
@@ -149,12 +145,12 @@ Partial Class IP_IPAjaxRequest
     End Sub
     Private Sub SchemeList(ByVal sWord As String)
         Dim strgenfun As New GenFunction
-        Dim objSysSettings As New IPAdmissionBLL()
+        Dim objIPBLL As New IPAdmissionBLL()
         Dim dtresult As New DataTable
         Dim strval As New StringBuilder
 
         Try
-            dtresult = objSysSettings.GetAllScheme(sWord)
+            dtresult = objIPBLL.GetAllScheme(sWord)
             If dtresult.Rows.Count > 0 Then
                 strval.AppendLine("<Ul>")
             End If
@@ -171,11 +167,11 @@ Partial Class IP_IPAjaxRequest
     End Sub
     Private Sub IP_Getid(ByVal searchval As String)
         Dim objGenFun As New GenFunction
-        Dim objSysSettings As New IPAdmissionBLL()
+        Dim objIPBLL As New IPAdmissionBLL()
         Dim id As New DataTable
         Dim stringval As New StringBuilder()
         Try
-            id = objSysSettings.GetID(searchval)
+            id = objIPBLL.GetID(searchval)
             If id.Rows.Count > 0 Then
                 stringval.AppendLine("<Ul>")
             End If
@@ -215,7 +211,6 @@ Partial Class IP_IPAjaxRequest
 #End Region
     Public Sub getprocategory(ByVal mhcode As String, seachval As String)
         Dim objbuild As New IPHeadBLL()
-        Dim uhid As String = ""
         Dim idSeries As New DataTable()
         Dim sstring As New StringBuilder
         Try

@@ -28,17 +28,13 @@ Partial Class IP_IPAjaxRequest
 
         Dim GFn As New GenFunction
         Dim BllIP As New IPAdmissionBLL
-        Dim bllAppointment As New AppointmentBLL
         Dim dtIP As New DataTable
-        Dim dtAppointment As New DataTable
         Dim sbScript As New StringBuilder
         Dim StrPtNo As String = ""
         Dim StrPttypeImg As String
         Dim count As Integer = 0
         Dim bllSettings As New SettingsBLL
         Dim hspSettingsDto As New HospitalSettingsDto
-        Dim Bll_reference As New ReferenceBLL
-        Dim Bll_Investigation As New InvestigationBLL
         Try
 
             Dim d1 As Date
@@ -319,7 +315,6 @@ Partial Class IP_IPAjaxRequest
             sbScript.AppendLine(" </div>")
 
 
-            Dim Query As String = ""
 
             sbScript.AppendLine("         <div id='DivRightSummary' style='' class='LGShadow'>                  ")
             sbScript.AppendLine(" " & vbTab & "<h1 style='margin-top: 0px;'>Summary Information</h1>             ")

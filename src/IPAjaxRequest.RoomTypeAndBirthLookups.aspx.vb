@@ -62,7 +62,6 @@ Partial Public Class IP_IPAjaxRequest
     End Sub
     Public Sub IP_GetSalutation(ByVal searchval As String)
         Dim objGenFn As New GenFunction
-        Dim objSetBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim objIPBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim dt As New DataTable
         Dim sbuf As New StringBuilder
@@ -84,7 +83,6 @@ Partial Public Class IP_IPAjaxRequest
     End Sub
     Public Sub IP_GetDelivery(ByVal searchval As String)
         Dim objGenFn As New GenFunction
-        Dim objSetBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim objIPBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim dt As New DataTable
         Dim sbuf As New StringBuilder
@@ -106,7 +104,6 @@ Partial Public Class IP_IPAjaxRequest
     End Sub
     Public Sub IP_GetDeliveryType(ByVal searchval As String)
         Dim objGenFn As New GenFunction
-        Dim objSetBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim objIPBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim dt As New DataTable
         Dim sbuf As New StringBuilder
@@ -128,7 +125,6 @@ Partial Public Class IP_IPAjaxRequest
     End Sub
     Public Sub IP_GetGravida(ByVal searchval As String)
         Dim objGenFn As New GenFunction
-        Dim objSetBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim objIPBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim dt As New DataTable
         Dim sbuf As New StringBuilder
@@ -150,7 +146,6 @@ Partial Public Class IP_IPAjaxRequest
     End Sub
     Public Sub IP_GetPara(ByVal searchval As String)
         Dim objGenFn As New GenFunction
-        Dim objSetBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim objIPBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim dt As New DataTable
         Dim sbuf As New StringBuilder
@@ -173,7 +168,6 @@ Partial Public Class IP_IPAjaxRequest
     Private Sub IP_GetReasonForAdmissionType2(ByVal searchval As String)
 
         Dim objGenFn As New GenFunction
-        Dim objSetBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim objIPBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim dt As New DataTable
         Dim sbuf As New StringBuilder
@@ -195,7 +189,6 @@ Partial Public Class IP_IPAjaxRequest
     End Sub
     Private Sub IP_GetRoomType(ByVal searchval As String)
         Dim objGenFn As New GenFunction
-        Dim objSetBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim objIPBLL As New Cylaza.Mediware.CAS.Domain.IPAdmissionBLL
         Dim dt As New DataTable
         Dim sbuf As New StringBuilder
@@ -220,7 +213,6 @@ Partial Public Class IP_IPAjaxRequest
         Dim sbuf As New Text.StringBuilder
         Dim dt As New DataTable
         Try
-            Dim strFacCode As String = ""
             dt = objIPBLL.RMBlockGetBedDetails(MhCode, searchval)
             If dt.Rows.Count > 0 And Not IsNothing(dt) Then
                 sbuf.AppendLine("<Ul>")

@@ -15,10 +15,8 @@ Partial Class IP_IPAjaxRequest
 #Region "IP_GetRoomTypeForIPBooking"
     Private Sub IP_GetRoomTypeForIPBooking(ByVal searchval As String)
         Dim genFunction As New GenFunction()
-        Dim oSettingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL()
         Dim objipadm As New IPAdmissionBLL
         Dim dtroomtype As New DataTable
-        Dim Strroomtype As String
         Dim sb As New System.Text.StringBuilder()
         Dim cp As Integer = 0
         Try
@@ -56,12 +54,9 @@ Partial Class IP_IPAjaxRequest
     Private Sub IP_GetRoomTypeBS(ByVal rccode As String, ByVal mhcode As String, Optional ByVal ptno As String = "", Optional ByVal blockedstats As String = "", Optional ByVal bookedroomtype As String = "", Optional ByVal nscode As String = "", Optional ByVal searchval As String = "", Optional ByVal Mode As String = "", Optional ByVal SharedRoomType As String = "")
 
         Dim genFunction As New GenFunction()
-        Dim oSettingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL()
         Dim objipadm As New IPAdmissionBLL
         Dim dtroomtype As New DataTable
-        Dim Strroomtype As String
         Dim sb As New System.Text.StringBuilder()
-        Dim NSCodes As String = ""
         Dim RoomType As String = ""
         Try
 
@@ -101,7 +96,6 @@ Partial Class IP_IPAjaxRequest
 #Region "Encounter Type Select"
     Private Sub IP_GetEncounterType(ByVal Type As String, ByVal searchval As String, Optional ByVal Emergency As String = "N")
         Dim genFunction As New GenFunction()
-        Dim oSettingsBLL As New Cylaza.Mediware.CAS.Domain.SettingsBLL()
         Dim objipadm As New IPAdmissionBLL
         Dim dtEncType As New DataTable
         Dim sb As New System.Text.StringBuilder()

@@ -21,11 +21,6 @@ Partial Public Class IP_IPAjaxRequest
     End Sub
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim f As New GenFunction
-        Dim PatientId As String = ""
-        Dim venue As String = ""
-        Dim strSharedRoomType As String = ""
-        Dim mhCode As String = ""
         ' Len of a missing session value is 0, so both an absent and an empty UserCode end the
         ' request with the plain text "Session Expired." before any lookup runs.
         If Len(Session("UserCode")) <= 0 Then
@@ -130,7 +125,7 @@ Partial Public Class IP_IPAjaxRequest
                 Case "getprocategory"
                     getprocategory(Request("MhCode"), Request("searchval"))
                 Case "RoomAlot"
-                    RoomAlotmnt()
+                    RoomAllotment()
                 Case "Getidproof"
                     IP_Getid(Request("searchval"))
                 Case "GetExchangeRate"

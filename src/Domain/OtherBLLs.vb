@@ -58,16 +58,4 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return Query("Select A.US_CODE, A.USC_SHORTNAME USERSHORTNAME From USERPROFILE A Where " & where)
         End Function
     End Class
-
-    ''' <summary>Created by the in-patient list; no member is called there.</summary>
-    Public Class AppointmentBLL
-    End Class
-
-    ''' <summary>Created by the in-patient list; no member is called there.</summary>
-    Public Class ReferenceBLL
-    End Class
-
-    ''' <summary>Created by the in-patient list; no member is called there.</summary>
-    Public Class InvestigationBLL
-    End Class
 End Namespace
